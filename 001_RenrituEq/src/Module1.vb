@@ -101,7 +101,7 @@ Module Module1
 
         '       問題の計算
         WindowTitle(DataFileName)
-        ' WindowTitle needs a "\" in DataFileName.
+        ' WindowTitle needs a directory separator in DataFileName.
         MainCalk()
 
         '   終了
@@ -2690,15 +2690,15 @@ ExitWhile:
         Next
     End Sub
     ''' <summary>
-    ''' The title shows the name after the last "\". DataFileName must contain a "\" before its last
-    ''' character; otherwise the scan reaches position 0 and Mid throws.
+    ''' The title shows the name after the last directory separator. DataFileName must contain one
+    ''' before its last character; otherwise the scan reaches position 0 and Mid throws.
     ''' </summary>
     Sub WindowTitle(ByVal DataFileName As String)
         Dim c As Integer
         c = Len(DataFileName)
         Do
             c = c - 1
-        Loop Until Mid(DataFileName, c, 1) = "\"
+        Loop Until Mid(DataFileName, c, 1) = IO.Path.DirectorySeparatorChar
         DataFileName = Right(DataFileName, Len(DataFileName) - c)
         Console.Title = "連立方程式　 問題 File [ " & DataFileName & " ]"
     End Sub

@@ -75,8 +75,8 @@ Public Class Dialog1
 
 
     ''' <summary>
-    ''' KH ends at the last backslash. For example, "C:\q\R-1.txt" gives KH=5, folder "C:\q\" and
-    ''' name "R-1.txt". With no backslash, the folder is "" and the whole string is returned.
+    ''' KH ends at the last directory separator. For example, "C:\q\R-1.txt" gives KH=5, folder "C:\q\"
+    ''' and name "R-1.txt". With no separator, the folder is "" and the whole string is returned.
     ''' </summary>
     Public Function Devide_FileName(ByVal FileName As String, ByRef FolderName As String) As String
 
@@ -88,7 +88,7 @@ Public Class Dialog1
             KH = Yen_Point
             Yen_Point = Yen_Point + 1
 
-            Yen_Point = InStr(Yen_Point, FileName, "\")
+            Yen_Point = InStr(Yen_Point, FileName, IO.Path.DirectorySeparatorChar)
 
         Loop Until Yen_Point = 0
 

@@ -725,13 +725,13 @@ PROBREAD_MAX:
 
     '   Window Title に 問題ファイル名を表示.
     Sub WindowTitle(ByVal DataFileName As String)
-        ' Shows only the file name: "folder\p.csv" gives "p.csv". DataFileName must contain "\";
-        ' with none, i reaches 0, where Mid raises an ArgumentException.
+        ' Shows only the file name: "folder\p.csv" gives "p.csv". DataFileName must contain the
+        ' directory separator; with none, i reaches 0, where Mid raises an ArgumentException.
         Dim i As Integer
         i = Len(DataFileName)
         Do
             i = i - 1
-        Loop Until Microsoft.VisualBasic.Mid(DataFileName, i, 1) = "\"
+        Loop Until Microsoft.VisualBasic.Mid(DataFileName, i, 1) = IO.Path.DirectorySeparatorChar
         DataFileName = Microsoft.VisualBasic.Right(DataFileName, Len(DataFileName) - i)
         Console.Title = "連立方程式　 問題 File [ " & DataFileName & " ]"
     End Sub

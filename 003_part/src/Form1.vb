@@ -36,9 +36,9 @@ Public Class Form1
 
     End Sub
     ''' <summary>
-    ''' Splits at the last backslash. For example, "C:\a\b.txt" gives "b.txt", and FolderName gets
-    ''' "C:\a\" with its trailing backslash. A name with no backslash gives an empty folder and the
-    ''' whole name.
+    ''' Splits at the last directory separator. For example, "C:\a\b.txt" gives "b.txt", and FolderName
+    ''' gets "C:\a\" with its trailing separator. A name with no separator gives an empty folder and
+    ''' the whole name.
     ''' </summary>
     Public Function Devide_FileName(ByVal FileName As String, ByRef FolderName As String) As String
         'パス名を構成要素に分割する  SocutXLSX.bas  3の17 ReDevide - パス文字列を分解する）を改造する
@@ -49,7 +49,7 @@ Public Class Form1
         Do
             p2 = p1
             p1 = p1 + 1
-            p1 = InStr(p1, FileName, "\")
+            p1 = InStr(p1, FileName, IO.Path.DirectorySeparatorChar)
         Loop Until p1 = 0
         FolderName = Microsoft.VisualBasic.Left(FileName, p2)
         ShortName = Microsoft.VisualBasic.Right(FileName, Len(FileName) - p2)
@@ -77,7 +77,7 @@ Public Class Form1
             MsgBox("問題ファイルを選んでから、[ 開く] ボタンを押してください" & vbNewLine & vbNewLine & " マウス か Tab-Keyと上下の矢印ボタン が使えます。", MsgBoxStyle.DefaultButton1, " お願い")
         Else
             ResultJudge = "OK"
-            ' FolderName already ends with a backslash, so no separator is added here.
+            ' FolderName already ends with the directory separator, so none is added here.
             DataFileName = FolderName + fName
             Me.Close()
         End If

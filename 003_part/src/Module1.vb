@@ -50,7 +50,7 @@ Module Module1
         Mem2 = ""
         Mem = ""
         Ans1 = ""
-        LKN = InStrRev(DataFileName, "\")
+        LKN = InStrRev(DataFileName, IO.Path.DirectorySeparatorChar)
         ' The writer opens in append mode, so the old result file is deleted first to start fresh.
         ' A missing file is not an error for File.Delete.
         IO.File.Delete(MyFolder_Val & "\R-Treat " & Right(DataFileName, Len(DataFileName) - LKN))
@@ -321,7 +321,7 @@ Module Module1
         OpenningIchi()
         Mem = ""
         Ans = ""
-        LKN = InStrRev(DataFileName, "\")
+        LKN = InStrRev(DataFileName, IO.Path.DirectorySeparatorChar)
         NFName = Right(DataFileName, Len(DataFileName) - LKN)
         IO.File.Delete(MyFolder_Val & "\L-ReMake " & NFName)
         KSTKP = MyFolder_Val & "\L-ReMake " & NFName
@@ -602,7 +602,7 @@ Module Module1
         OpenningFuto()
         Mem = ""
         Ans = ""
-        LKN = InStrRev(DataFileName, "\")
+        LKN = InStrRev(DataFileName, IO.Path.DirectorySeparatorChar)
         NFName = Right(DataFileName, Len(DataFileName) - LKN)
         IO.File.Delete(MyFolder_Val & "\F-ReMake " & NFName)
         KSTKP = MyFolder_Val & "\F-ReMake " & NFName
@@ -839,10 +839,10 @@ Module Module1
         Dim Index As Integer
 
         Index = Len(DataFileName)
-        ' The path needs a "\" before its last character; the loop has no other exit.
+        ' The path needs a directory separator before its last character; the loop has no other exit.
         Do
             Index = Index - 1
-        Loop Until Mid(DataFileName, Index, 1) = "\"
+        Loop Until Mid(DataFileName, Index, 1) = IO.Path.DirectorySeparatorChar
         DataFileName = Right(DataFileName, Len(DataFileName) - Index)
         Console.Title = "一元一次方程式　 問題 File [ " & DataFileName & " ]"
 
