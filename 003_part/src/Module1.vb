@@ -7,7 +7,8 @@ Module Module1
 
     Sub Main()
 
-        ' 2 selects inequalities.
+        ' The first command-line argument, 0, 1 or 2, selects the mode; 2 selects inequalities.
+        If My.Application.CommandLineArgs.Count > 0 Then Switch = Val(My.Application.CommandLineArgs(0))
         Select Case Switch
             Case 0
                 DataFileTopFlag1 = "L-"
