@@ -47,14 +47,14 @@ Module Module1
     '   MemLeftExp :  左辺式記憶配列     MainCalk
     '   MemRightExp :  右辺式記憶配列
     '   MemCommand: 入力文記憶配列
-    Public MemLeftExp(Tekazu + 1, 2) As String
+    Public MemLeftExp(Tekazu + 3, 2) As String
     ''' <summary>
     ''' Column 1 of each slot is the display form and column 2 the inner form (see HozonExp). Slot
-    ''' numbers match the [n] labels shown to the learner, and Tekazu + 1 is the highest valid
+    ''' numbers match the [n] labels shown to the learner, and Tekazu + 3 is the highest valid
     ''' index.
     ''' </summary>
-    Public MemRightExp(Tekazu + 1, 2) As String
-    Public MemCommand(Tekazu + 1) As String
+    Public MemRightExp(Tekazu + 3, 2) As String
+    Public MemCommand(Tekazu + 3) As String
     Public DB1Top As Object = 30, DB1Left As Object = 400
 
     '  SukeShiyoSW : 助さん使用スイッチ 1 = yes,  0 = no
@@ -848,12 +848,12 @@ Module Module1
         Console.Write("      [Enter]   or   bye_now  ? ")
     End Sub
     ''' <summary>
-    ''' Clears slots 1 to Tekazu + 1, the arrays' upper bound; slot 0 is never used.
+    ''' Clears slots 1 to Tekazu + 3, the arrays' upper bound; slot 0 is never used.
     ''' </summary>
     Sub InitMemory(ByVal Tekazu)
         Dim i As Integer
         '        記憶メモリー配列のクリヤー
-        For i = 1 To Tekazu + 1
+        For i = 1 To Tekazu + 3
             MemLeftExp(i, 1) = "" : MemRightExp(i, 1) = ""
             MemLeftExp(i, 2) = "" : MemRightExp(i, 2) = ""
             MemCommand(i) = ""
