@@ -265,9 +265,9 @@ Module Module1
                                 If (MemLeftExp(MaxShikiNo, 1) <> MemLeftExp(MaxShikiNo + 1, 1) Or
                                   MemRightExp(MaxShikiNo, 1) <> MemRightExp(MaxShikiNo + 1, 1)) Then
                                     Console.ForegroundColor = ConsoleColor.Yellow
-                                    Console.WriteLine(vbCrLf & "[ " & MaxShikiNo - 1 & " ]式を計算します。")
+                                    Console.WriteLine(vbCrLf & "[ " & MaxShikiNo & " ]式を計算します。")
                                     MaxShikiNo = MaxShikiNo + 1
-                                    MemCommand(MaxShikiNo) = "[" & MaxShikiNo & "]c"
+                                    MemCommand(MaxShikiNo) = "[" & MaxShikiNo - 1 & "]c"
                                     Console.ForegroundColor = MojiColor
                                     LeftExp = MemLeftExp(MaxShikiNo, 1) : RightExp = MemRightExp(MaxShikiNo, 1)
                                     Call Module1.ShikiHyoji(MaxShikiNo,
