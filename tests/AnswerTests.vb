@@ -1,0 +1,101 @@
+''' <summary>003_part: the answer files, and the rules they rest on.</summary>
+Public Class AnswerTests
+
+    ' Each job runs as Main runs it once the mode has set the file prefixes.
+    <Fact>
+    Sub SystemsJobWritesRTreatAndCopiesRemLines()
+        Ui.Run(Sub()
+                   Ui.Answer(Ui.Pick("R-q.txt"))
+                   Part.DataFileTopFlag1 = "R-" : Part.DataFileTopFlag2 = "r-"
+                   Part.RenrituMain()
+               End Sub, {}, {"R-q.txt", "1,x+y=3,x-y=1,,", "rem kept", "4,x/2+y/3=2,2(x+y)=10,,"})
+        Assert.Equal({"1,x+y=3,x-y=1,(x,y)=(2,1)", "rem kept", "4,x/2+y/3=2,2(x+y)=10,(x,y)=(2,3)"},
+                     Ui.Written("R-Treat R-q.txt"))
+    End Sub
+
+    <Fact>
+    Sub LinearJobWritesLReMake()
+        Ui.Run(Sub()
+                   Ui.Answer(Ui.Pick("L-lin.txt"))
+                   Part.DataFileTopFlag1 = "L-" : Part.DataFileTopFlag2 = "l-"
+                   Part.IchiGenMain()
+               End Sub, {}, {"L-lin.txt", "1,2x+1=5,", "2,x/2+1/3=0,", "3,3(x-1)=2x+4,"})
+        Assert.Equal({"1,2x+1=5,x=2", "2,x/2+1/3=0,x=-2/3", "3,3(x-1)=2x+4,x=7"}, Ui.Written("L-ReMake L-lin.txt"))
+    End Sub
+
+    <Fact>
+    Sub InequalityJobWritesFReMake()
+        Ui.Run(Sub()
+                   Ui.Answer(Ui.Pick("F-ineq.txt"))
+                   Part.DataFileTopFlag1 = "F-" : Part.DataFileTopFlag2 = "f-"
+                   Part.FutoMain()
+               End Sub, {}, {"F-ineq.txt", "1,2x+1<=5,", "2,-2x>4,", "3,x/2+1/3<0,"})
+        Assert.Equal({"1,2x+1<=5,x<=2", "2,-2x>4,x<-2", "3,x/2+1/3<0,x<-2/3"}, Ui.Written("F-ReMake F-ineq.txt"))
+    End Sub
+
+    <Fact>
+    Sub PickersSplitPathsAtTheSystemSeparator()
+        Dim full = Path.Combine("q", "R-1.txt"), folder As String = Nothing
+        Assert.Equal("R-1.txt", New 解答作成.Form1().Devide_FileName(full, folder))
+        Assert.Equal("q" & Path.DirectorySeparatorChar, folder)
+        Assert.Equal("R-1.txt", New ConsoleApplication1.Dialog1().Devide_FileName(full, folder))
+        Assert.Equal("q" & Path.DirectorySeparatorChar, folder)
+    End Sub
+
+    <Theory>
+    <InlineData("x+y", "3", "x-y", "1", "(x,y)=(2,1)")>
+    <InlineData("2x+3y", "1", "4x-y", "9", "(x,y)=(2,-1)")>
+    <InlineData("x+y", "1", "2x+2y", "2", "(x,y)=T")>
+    <InlineData("x+y", "1", "x+y", "2", "(x,y)=N")>
+    Sub MakeAnswerRenSolvesOrNamesTOrN(l1 As String, r1 As String, l2 As String, r2 As String, expected As String)
+        Dim answer As String = Nothing
+        Ui.Run(Sub() answer = Part.MakeAnswerRen(l1, r1, l2, r2), {})
+        Assert.Equal(expected, answer)
+    End Sub
+
+    <Theory>
+    <InlineData("2x+1", "5", "x=2")>
+    <InlineData("x/2+1/3", "0", "x=-2/3")>
+    <InlineData("3(x-1)", "2x+4", "x=7")>
+    Sub MakeAnswerLinReducesTheSolution(l As String, r As String, expected As String)
+        Dim answer As String = Nothing
+        Ui.Run(Sub() answer = Part.MakeAnswerLin(l, r), {})
+        Assert.Equal(expected, answer)
+    End Sub
+
+    <Theory>
+    <InlineData("2x+1", "5", "≦", "x<=2")>
+    <InlineData("-2x", "4", "＞", "x<-2")>
+    Sub MakeAnswerFutoFlipsOnANegativeCoefficient(l As String, r As String, relation As String, expected As String)
+        Dim answer As String = Nothing
+        Ui.Run(Sub() answer = Part.MakeAnswerFuto(l, r, relation), {})
+        Assert.Equal(expected, answer)
+    End Sub
+
+    <Theory>
+    <InlineData("rem 1,x+y=3,x-y=1,,", False)>
+    <InlineData("1,x+y=3,x-y=1,", False)>
+    <InlineData("1,x+y=3,x-y=1,,", True)>
+    <InlineData("1,x+y=3,x-y=1,(x,y)=(2,1)", True)>
+    Sub MondaiHanteiRenTakesFourOrFiveCommas(line As String, expected As Boolean)
+        Assert.Equal(expected, Part.MondaiHanteiRen(line))
+    End Sub
+
+    <Fact>
+    Sub BadInputIsReportedWithFileAndLine()
+        Dim letters, signs, clean As Boolean
+        Part.DataFileName = "R-q.txt"
+        Dim out = Ui.Run(Sub()
+                             letters = Part.HensuCheck("7", "x+y+z", 2)
+                             signs = Part.KigouCheck("8", "2x*3=y")
+                             clean = Part.HensuCheck("9", "2x+3y", 2) Or Part.KigouCheck("9", "[2](x+1)/3-y=0")
+                         End Sub, {})
+        Assert.True(letters)
+        Assert.True(signs)
+        Assert.False(clean)
+        Assert.Contains("R-q.txt : 7 の方程式内に、", out)
+        Assert.Contains("R-q.txt : 8 の方程式内に、", out)
+        Assert.Contains("仕様外の文字 [ *", out)
+        Assert.DoesNotContain(": 9", out)
+    End Sub
+End Class
