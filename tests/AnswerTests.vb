@@ -1,36 +1,38 @@
 ''' <summary>003_part: the answer files, and the rules they rest on.</summary>
 Public Class AnswerTests
 
-    ' Each job runs as Main runs it once the mode has set the file prefixes.
+    ''' <summary>
+    ''' Runs one answer job as Main runs it once the mode has set the file prefixes, picking the
+    ''' problem file, and returns the answer file it wrote.
+    ''' </summary>
+    Private Shared Function AnswerJob(prefix As String, job As Action, problems As String(), answers As String) As String()
+        Ui.Run(Sub()
+                   Ui.Answer(Ui.Pick(problems(0)))
+                   Part.DataFileTopFlag1 = prefix : Part.DataFileTopFlag2 = LCase(prefix)
+                   job()
+               End Sub, {}, problems)
+        Return Ui.Written(answers)
+    End Function
+
     <Fact>
     Sub SystemsJobWritesRTreatAndCopiesRemLines()
-        Ui.Run(Sub()
-                   Ui.Answer(Ui.Pick("R-q.txt"))
-                   Part.DataFileTopFlag1 = "R-" : Part.DataFileTopFlag2 = "r-"
-                   Part.RenrituMain()
-               End Sub, {}, {"R-q.txt", "1,x+y=3,x-y=1,,", "rem kept", "4,x/2+y/3=2,2(x+y)=10,,"})
         Assert.Equal({"1,x+y=3,x-y=1,(x,y)=(2,1)", "rem kept", "4,x/2+y/3=2,2(x+y)=10,(x,y)=(2,3)"},
-                     Ui.Written("R-Treat R-q.txt"))
+                     AnswerJob("R-", AddressOf Part.RenrituMain,
+                               {"R-q.txt", "1,x+y=3,x-y=1,,", "rem kept", "4,x/2+y/3=2,2(x+y)=10,,"}, "R-Treat R-q.txt"))
     End Sub
 
     <Fact>
     Sub LinearJobWritesLReMake()
-        Ui.Run(Sub()
-                   Ui.Answer(Ui.Pick("L-lin.txt"))
-                   Part.DataFileTopFlag1 = "L-" : Part.DataFileTopFlag2 = "l-"
-                   Part.IchiGenMain()
-               End Sub, {}, {"L-lin.txt", "1,2x+1=5,", "2,x/2+1/3=0,", "3,3(x-1)=2x+4,"})
-        Assert.Equal({"1,2x+1=5,x=2", "2,x/2+1/3=0,x=-2/3", "3,3(x-1)=2x+4,x=7"}, Ui.Written("L-ReMake L-lin.txt"))
+        Assert.Equal({"1,2x+1=5,x=2", "2,x/2+1/3=0,x=-2/3", "3,3(x-1)=2x+4,x=7"},
+                     AnswerJob("L-", AddressOf Part.IchiGenMain,
+                               {"L-lin.txt", "1,2x+1=5,", "2,x/2+1/3=0,", "3,3(x-1)=2x+4,"}, "L-ReMake L-lin.txt"))
     End Sub
 
     <Fact>
     Sub InequalityJobWritesFReMake()
-        Ui.Run(Sub()
-                   Ui.Answer(Ui.Pick("F-ineq.txt"))
-                   Part.DataFileTopFlag1 = "F-" : Part.DataFileTopFlag2 = "f-"
-                   Part.FutoMain()
-               End Sub, {}, {"F-ineq.txt", "1,2x+1<=5,", "2,-2x>4,", "3,x/2+1/3<0,"})
-        Assert.Equal({"1,2x+1<=5,x<=2", "2,-2x>4,x<-2", "3,x/2+1/3<0,x<-2/3"}, Ui.Written("F-ReMake F-ineq.txt"))
+        Assert.Equal({"1,2x+1<=5,x<=2", "2,-2x>4,x<-2", "3,x/2+1/3<0,x<-2/3"},
+                     AnswerJob("F-", AddressOf Part.FutoMain,
+                               {"F-ineq.txt", "1,2x+1<=5,", "2,-2x>4,", "3,x/2+1/3<0,"}, "F-ReMake F-ineq.txt"))
     End Sub
 
     <Fact>

@@ -1,6 +1,15 @@
 ''' <summary>001_RenrituEq: the tutor's session, and the rules and refusals it rests on.</summary>
 Public Class TutorTests
 
+    ''' <summary>Reads the problem file and runs MainCalk on typed instructions, as after 隠さん.</summary>
+    Private Shared Function Session(input As String(), problems As String()) As String
+        Return Ui.Run(Sub()
+                          Tutor.ReadProblem(problems(0))
+                          Tutor.SukeShiyoSW = 0
+                          Tutor.MainCalk()
+                      End Sub, input, problems)
+    End Function
+
     <Fact>
     Sub SolvingSessionFromPickerAndHelperToTheClosingMessage()
         Tutor.SukeShiyoSW = 1
@@ -27,12 +36,8 @@ Public Class TutorTests
 
     <Fact>
     Sub MultiplyingAFractionEquationThenCalculating()
-        Dim out = Ui.Run(Sub()
-                             Tutor.ReadProblem("R-f.txt")
-                             Tutor.SukeShiyoSW = 0
-                             Tutor.MainCalk()
-                         End Sub, {"[1]に6をかける", "[3]を計算する", "不定", ""},
-                         {"R-f.txt", "1,x/2+y/3=2,3x+2y=12,(x,y)=T"})
+        Dim out = Session({"[1]に6をかける", "[3]を計算する", "不定", ""},
+                          {"R-f.txt", "1,x/2+y/3=2,3x+2y=12,(x,y)=T"})
         Assert.Contains("　( ―＋― )×６ = ( ２ )×６   ・・・ [3]", out)
         Assert.Contains("[ 3 ]式を計算します。", out)
         Assert.Contains("　３χ＋２ｙ = １２   ・・・ [4]", out)
@@ -42,12 +47,8 @@ Public Class TutorTests
 
     <Fact>
     Sub RefusalsLeaveTheProblemOpen()
-        Dim out = Ui.Run(Sub()
-                             Tutor.ReadProblem("R-t.txt")
-                             Tutor.SukeShiyoSW = 0
-                             Tutor.MainCalk()
-                         End Sub, {"[7]をたす", "[1]と[2]が解です", "[1]を0でわる", "不能", "不定", ""},
-                         {"R-t.txt", "1,x+y=1,2x+2y=2,(x,y)=T"})
+        Dim out = Session({"[7]をたす", "[1]と[2]が解です", "[1]を0でわる", "不能", "不定", ""},
+                          {"R-t.txt", "1,x+y=1,2x+2y=2,(x,y)=T"})
         Assert.Contains(" [ 7 ]式は、ありません。", out)
         Assert.Contains(" [1]式と[2]式では、解になりません。", out)
         Assert.Contains(" 分母が 0 は計算できません。", out)
@@ -59,11 +60,7 @@ Public Class TutorTests
     Sub PastThirtyStepsRetryShowsTheProblemAgainAndNextMovesOn()
         Dim steps = Enumerable.Repeat("[1]に1をたす", 14)
         Dim input = steps.Concat({"R"}).Concat(steps).Concat({"N", "不定", ""}).ToArray()
-        Dim out = Ui.Run(Sub()
-                             Tutor.ReadProblem("R-p.txt")
-                             Tutor.SukeShiyoSW = 0
-                             Tutor.MainCalk()
-                         End Sub, input, {"R-p.txt", "1,x+y=3,x-y=1,(x,y)=(2,1)", "2,x+y=1,2x+2y=2,(x,y)=T"})
+        Dim out = Session(input, {"R-p.txt", "1,x+y=3,x-y=1,(x,y)=(2,1)", "2,x+y=1,2x+2y=2,(x,y)=T"})
         Assert.Equal(2, out.Split({"もう一度挑戦しましょうか(R)"}, StringSplitOptions.None).Length - 1)
         Assert.Equal(2, out.Split({"〈 第 1 問 〉"}, StringSplitOptions.None).Length - 1)
         Assert.Contains("〈 第 2 問 〉", out)
