@@ -50,9 +50,7 @@ Public Class AnswerTests
     <InlineData("x+y", "1", "2x+2y", "2", "(x,y)=T")>
     <InlineData("x+y", "1", "x+y", "2", "(x,y)=N")>
     Sub MakeAnswerRenSolvesOrNamesTOrN(l1 As String, r1 As String, l2 As String, r2 As String, expected As String)
-        Dim answer As String = Nothing
-        Ui.Run(Sub() answer = Part.MakeAnswerRen(l1, r1, l2, r2), {})
-        Assert.Equal(expected, answer)
+        Assert.Equal(expected, Ui.Quiet(Function() Part.MakeAnswerRen(l1, r1, l2, r2)))
     End Sub
 
     <Theory>
@@ -60,18 +58,14 @@ Public Class AnswerTests
     <InlineData("x/2+1/3", "0", "x=-2/3")>
     <InlineData("3(x-1)", "2x+4", "x=7")>
     Sub MakeAnswerLinReducesTheSolution(l As String, r As String, expected As String)
-        Dim answer As String = Nothing
-        Ui.Run(Sub() answer = Part.MakeAnswerLin(l, r), {})
-        Assert.Equal(expected, answer)
+        Assert.Equal(expected, Ui.Quiet(Function() Part.MakeAnswerLin(l, r)))
     End Sub
 
     <Theory>
     <InlineData("2x+1", "5", "≦", "x<=2")>
     <InlineData("-2x", "4", "＞", "x<-2")>
     Sub MakeAnswerFutoFlipsOnANegativeCoefficient(l As String, r As String, relation As String, expected As String)
-        Dim answer As String = Nothing
-        Ui.Run(Sub() answer = Part.MakeAnswerFuto(l, r, relation), {})
-        Assert.Equal(expected, answer)
+        Assert.Equal(expected, Ui.Quiet(Function() Part.MakeAnswerFuto(l, r, relation)))
     End Sub
 
     <Theory>

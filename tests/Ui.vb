@@ -80,6 +80,13 @@ Module Ui
         Return out.ToString().Replace(vbCrLf, vbLf)
     End Function
 
+    ''' <summary>The value of a computation that prints as it goes, with its printing left out.</summary>
+    Function Quiet(Of T)(compute As Func(Of T)) As T
+        Dim result As T
+        Run(Sub() result = compute(), {})
+        Return result
+    End Function
+
     ''' <summary>The non-empty lines of a file that the last Run left in its folder.</summary>
     Function Written(name As String) As String()
         Return File.ReadAllLines(Path.Combine(Folder, name)).Where(Function(l) l <> "").ToArray()
