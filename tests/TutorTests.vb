@@ -47,8 +47,12 @@ Public Class TutorTests
 
     <Fact>
     Sub RefusalsLeaveTheProblemOpen()
-        Dim out = Session({"[7]をたす", "[1]と[2]が解です", "[1]を0でわる", "不能", "不定", ""},
+        Dim out = Session({"[1]に[3]をたす", "[1]から[3]をひく", "[7]をたす", "[1]と[2]が解です", "[1]を0でわる",
+                           "[1]に[2]をたす", "不能", "不定", ""},
                           {"R-t.txt", "1,x+y=1,2x+2y=2,(x,y)=T"})
+        Assert.Equal(2, out.Split({" [ 3 ]式はありません。"}, StringSplitOptions.None).Length - 1)
+        Assert.Contains("――――   ・・・ [3]", out)
+        Assert.Contains("　３χ＋３ｙ = ３   ・・・ [4]", out)
         Assert.Contains(" [ 7 ]式は、ありません。", out)
         Assert.Contains(" [1]式と[2]式では、解になりません。", out)
         Assert.Contains(" 分母が 0 は計算できません。", out)

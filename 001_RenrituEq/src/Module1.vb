@@ -315,7 +315,7 @@ Module Module1
                     CheckOperatorNum(PCom)
                     Dim PNum As Integer = CInt(Val(PCommand))
                     ' The bracket must hold only digits and must name an existing slot.
-                    If 0 < PNum And PNum <= i And PCom = "" Then
+                    If 0 < PNum And PNum < i And PCom = "" Then
                         '      式の間への挿入　式の書き下しあり
                         Call ShikinoKaGen(i, ShikiNoFront, Comm)
                         ' ShikinoKaGen stored the combined equation and then moved i on to the
