@@ -61,6 +61,26 @@ Public Class TutorTests
     End Sub
 
     <Fact>
+    Sub HelpHandsThePageToTheDesktopOpenerAndTheSessionGoesOn()
+        ' xdg-open gives the page to the viewer named in BROWSER when the desktop names none.
+        Environment.SetEnvironmentVariable("BROWSER", "sh viewer.sh")
+        Try
+            Dim out = Ui.Run(Sub()
+                                 Tutor.ReadProblem("R-t.txt")
+                                 Tutor.SukeShiyoSW = 0
+                                 Tutor.MainCalk()
+                                 Threading.SpinWait.SpinUntil(Function() File.Exists("opened"), 20000)
+                             End Sub, {"help", "list", "不定", ""},
+                             {"R-t.txt", "1,x+y=1,2x+2y=2,(x,y)=T"}, {"連立二元一次方程式 Help.mht", "page"},
+                             {"viewer.sh", "printf %s ""$1"" > o; mv o opened"})
+            Assert.Equal({"連立二元一次方程式 Help.mht"}, Ui.Written("opened"))
+            Assert.Contains("[ 1 ]  x+y = 1: ", out)
+        Finally
+            Environment.SetEnvironmentVariable("BROWSER", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Sub PastThirtyStepsRetryShowsTheProblemAgainAndNextMovesOn()
         Dim steps = Enumerable.Repeat("[1]に1をたす", 14)
         Dim input = steps.Concat({"R"}).Concat(steps).Concat({"N", "不定", ""}).ToArray()

@@ -944,8 +944,13 @@ Module Module1
             Case "help"
                 p = New Process
                 ' The file name is relative, so it is looked up in the current directory and
-                ' opened with the program associated with .mht.
+                ' opened with the program associated with .mht; on Unix xdg-open is the one that
+                ' opens it, since Mono refuses to start a document itself.
                 p.StartInfo.FileName = HelpHtmlFile
+                If Environment.OSVersion.Platform = PlatformID.Unix Then
+                    p.StartInfo.FileName = "xdg-open"
+                    p.StartInfo.Arguments = """" & HelpHtmlFile & """"
+                End If
                 p.Start()
             Case "不定", "ふてい", "t", "不定で"
                 ' Becomes an instruction to equation 1, so it passes InnerCommandTest and reaches
