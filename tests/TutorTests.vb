@@ -119,11 +119,15 @@ Public Class TutorTests
     End Sub
 
     <Fact>
-    Sub HelperDialogComposesASentenceThatBecomesAnInstruction()
+    Sub HelperDialogClearsWithoutClosingAndComposesASentenceThatBecomesAnInstruction()
         Tutor.MaxShikiNo = 3
         Dim dialog As New RenrituEq.Dialog2()
+        Dim cleared As String() = Nothing
         Ui.Run(Sub()
                    Ui.Answer(Sub(f)
+                                 dialog.ShikiBanComboBox.Text = "2"
+                                 dialog.ClearButton.PerformClick()
+                                 cleared = {dialog.ShikiBanComboBox.Text, dialog.IraiBunLabel.Text}
                                  dialog.ShikiBanComboBox.Text = "1"
                                  dialog.ShikiBanComboBox2.Text = "2"
                                  dialog.IraiNaiyoComboBox.SelectedItem = "を足す。"
@@ -131,9 +135,21 @@ Public Class TutorTests
                              End Sub)
                    dialog.ShowDialog()
                End Sub, {})
+        Assert.Equal({"", "[]式"}, cleared)
         Assert.Equal("[1]式に[2]式を足す。", Tutor.WindowCommand)
         Dim command = StrConv(Tutor.WindowCommand, VbStrConv.Lowercase + VbStrConv.Narrow)
         Assert.Equal("[1]+[2]", Tutor.MakeInnerOrder2(Tutor.MakeInnerOrder1(command)))
+        ' A close right after クリア closes at once and hides the helper.
+        dialog = New RenrituEq.Dialog2()
+        Ui.Run(Sub()
+                   Ui.Answer(Sub(f)
+                                 dialog.ClearButton.PerformClick()
+                                 dialog.Close()
+                                 dialog.Hide() ' ends the dialog where the close was refused
+                             End Sub)
+                   dialog.ShowDialog()
+               End Sub, {})
+        Assert.Equal("隠さん", Tutor.WindowCommand)
     End Sub
 
     <Fact>

@@ -11,6 +11,9 @@ Public Class Dialog2
 
         ' The default outcome, so closing without OK sends "隠さん" instead of a half-built sentence.
         ResultJudge = "kakusan"
+        ' クリア and Esc only clear the fields. Without a DialogResult the button starts no close
+        ' (Mono's CancelButton setter gives it Cancel, and Mono closes the dialog at once on that).
+        ClearButton.DialogResult = DialogResult.None
 
         ShikiBanComboBox.Text = ""
         ShikiBanComboBox2.Text = ""
@@ -70,8 +73,6 @@ Public Class Dialog2
         IraiNaiyoComboBox.Visible = True
 
         ShikiBanComboBox.Select()
-
-        ResultJudge = "Clear"
     End Sub
 
     Private Sub Dialog2_Helpbutton_Click(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
@@ -81,9 +82,9 @@ Public Class Dialog2
     End Sub
 
     ''' <summary>
-    ''' Runs for OK, Clear, Esc and the title-bar close alike, so ResultJudge records which one
-    ''' started the close. Only "OK" returns the composed sentence; "X" and "kakusan" return the
-    ''' hide command "隠さん".
+    ''' Runs for OK and the title-bar close alike, so ResultJudge records which one started the
+    ''' close. Only "OK" returns the composed sentence; "X" and "kakusan" return the hide command
+    ''' "隠さん". クリア and Esc start no close, and leave ResultJudge at "kakusan".
     ''' </summary>
     Private Sub Dialog1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         Select Case ResultJudge
@@ -95,9 +96,8 @@ Public Class Dialog2
 
                 WindowCommand = ("隠さん")
 
-            ' "Clear" lands here: ClearButton is the CancelButton with DialogResult Cancel, so it
-            ' starts a close. The close is cancelled to keep the dialog open, and ResultJudge is
-            ' reset so the next plain close hides it.
+            ' Any other value keeps the dialog open, and ResultJudge is reset so the next plain
+            ' close hides it.
             Case Else
 
                 e.Cancel = True
