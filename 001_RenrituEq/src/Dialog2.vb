@@ -96,14 +96,6 @@ Public Class Dialog2
 
                 WindowCommand = ("隠さん")
 
-            ' Any other value keeps the dialog open, and ResultJudge is reset so the next plain
-            ' close hides it.
-            Case Else
-
-                e.Cancel = True
-
-                ResultJudge = "kakusan"
-
         End Select
     End Sub
 
