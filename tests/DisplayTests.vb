@@ -37,6 +37,9 @@ Public Class DisplayTests
         shi = "" : ka = "" : bo = ""
         Assert.Equal(0, Display.JointHenS("2x+y", shi, ka, bo))
         Assert.Equal("２χ＋ｙ", ka)
+        shi = "" : ka = "" : bo = ""
+        Display.JointHenS("[2](x+y)/3", shi, ka, bo)
+        Assert.Equal({"２( χ＋ｙ )", "――――――", "　　 ３ 　　"}, {shi, ka, bo})
     End Sub
 
     <Fact>

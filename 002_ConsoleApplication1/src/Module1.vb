@@ -116,7 +116,7 @@ Partial Module Module1
         Console.Write(vbCrLf & "  ・・・   End 　[Enter] ")
         ' Row of the End prompt, so the closing message is written back onto that row after Enter.
         Dim ypos = Console.CursorTop
-        Console.Read()                                 ' close the console.
+        Console.ReadLine()                                 ' close the console.
         Console.CursorTop = ypos
         Console.WriteLine("  ・・・   End   ・・・・・・・・・   Bye !!")
 
@@ -562,7 +562,7 @@ PROBREAD_MAX:
             End If
 
             ' (6)	 ( ) ( )
-            If NewExp <> "" And MainKakko_mae <> 1 And MainKakko_ushi <> Len(NewExp) Then
+            If NewExp <> "" And (MainKakko_mae <> 1 Or KyuKakko_ushi + 1 = Slash) And MainKakko_ushi <> Len(NewExp) Then
                 ' Two round groups stand side by side. When the first outer pair closes at "）（",
                 ' each half is laid out separately.
                 KinouKakko_mae = InStr(NewExp, "）（")
@@ -593,6 +593,7 @@ PROBREAD_MAX:
                     NewExp = ""
                 End If
                 ' (9)
+                ' A bracketed coefficient before a round group: [2](x+y)/3 is laid out as [2(x+y)]/3.
                 If 1 = MainKakko_mae And MainKakko_ushi + 1 = KyuKakko_mae And KyuKakko_ushi + 1 = Slash Then
                     If DispCalkRoadHyoji Then Console.WriteLine("<<9>> " & NewExp)
                     NewExp = "［" _
