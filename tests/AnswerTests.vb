@@ -23,16 +23,17 @@ Public Class AnswerTests
 
     <Fact>
     Sub LinearJobWritesLReMake()
-        Assert.Equal({"1,2x+1=5,x=2", "2,x/2+1/3=0,x=-2/3", "3,3(x-1)=2x+4,x=7"},
+        Assert.Equal({"1,2x+1=5,x=2", "2,x/2+1/3=0,x=-2/3", "3,3(x-1)=2x+4,x=7", "4,=2x-4,x=2"},
                      AnswerJob("L-", AddressOf Part.IchiGenMain,
-                               {"L-lin.txt", "1,2x+1=5,", "2,x/2+1/3=0,", "3,3(x-1)=2x+4,"}, "L-ReMake L-lin.txt"))
+                               {"L-lin.txt", "1,2x+1=5,", "2,x/2+1/3=0,", "3,3(x-1)=2x+4,", "4,=2x-4,"}, "L-ReMake L-lin.txt"))
     End Sub
 
     <Fact>
     Sub InequalityJobWritesFReMake()
-        Assert.Equal({"1,2x+1<=5,x<=2", "2,-2x>4,x<-2", "3,x/2+1/3<0,x<-2/3"},
+        ' An old answer's "=" is not the relation, and a line with no < or > is left out.
+        Assert.Equal({"1,2x+1<=5,x<=2", "2,-2x>4,x<-2", "3,x/2+1/3<0,x<-2/3", "4,2x+1<5,x<2"},
                      AnswerJob("F-", AddressOf Part.FutoMain,
-                               {"F-ineq.txt", "1,2x+1<=5,", "2,-2x>4,", "3,x/2+1/3<0,"}, "F-ReMake F-ineq.txt"))
+                               {"F-ineq.txt", "1,2x+1<=5,", "2,-2x>4,", "3,x/2+1/3<0,", "4,2x+1<5,x<=2", "5,2x+1=5,"}, "F-ReMake F-ineq.txt"))
     End Sub
 
     <Fact>
@@ -79,15 +80,23 @@ Public Class AnswerTests
 
     <Fact>
     Sub BadInputIsReportedWithFileAndLine()
-        Dim letters, signs, clean As Boolean
+        Dim letters, signs, open, openIneq, clean As Boolean, mae, ushiro As Integer
         Part.DataFileName = "R-q.txt"
         Dim out = Ui.Run(Sub()
                              letters = Part.HensuCheck("7", "x+y+z", 2)
                              signs = Part.KigouCheck("8", "2x*3=y")
+                             open = Part.KigouCheck("10", "2(x+1=5")
+                             openIneq = Part.FutoTest("2(x+1<5", "11")
                              clean = Part.HensuCheck("9", "2x+3y", 2) Or Part.KigouCheck("9", "[2](x+1)/3-y=0")
                          End Sub, {})
         Assert.True(letters)
         Assert.True(signs)
+        Assert.True(open)
+        Assert.True(openIneq)
+        Assert.Contains("R-q.txt : 10 の方程式内に、" & vbLf & "括弧 ( ) [ ] が対になっていません。", out)
+        ' A bracket left open runs the term to the end of the text.
+        Part.KouIchiJohoZen("２（ｘ＋１", mae, ushiro)
+        Assert.Equal(5, ushiro)
         Assert.False(clean)
         Assert.Contains("R-q.txt : 7 の方程式内に、", out)
         Assert.Contains("R-q.txt : 8 の方程式内に、", out)

@@ -73,13 +73,14 @@ Module Module1
                         Console.ReadLine()
                     End If
                     LKB = InStr(ChkStrings, ",")
-                    LUK = InStr(ChkStrings, "=")
+                    LUK = InStr(ChkStrings, "=") : If LUK > LKB Then LUK = 0
                     If LUK > 0 Then
                         Exp1 = TransForm(Left(ChkStrings, LUK - 1), " ", "", 1)
                         Mem1 = TransForm(Mid(ChkStrings, LUK + 1, LKB - LUK - 1), " ", "", 1)
                         ChkStrings = Right(ChkStrings, Len(ChkStrings) - LKB)
                         LKB = InStr(ChkStrings, ",")
-                        LUK = InStr(ChkStrings, "=")
+                        LUK = InStr(ChkStrings, "=") : If LUK > LKB Then LUK = 0
+                        Exp2 = "" : Mem2 = ""
                         If LUK > 0 Then
                             Exp2 = TransForm(Left(ChkStrings, LUK - 1), " ", "", 1)
                             Mem2 = TransForm(Mid(ChkStrings, LUK + 1, LKB - LUK - 1), " ", "", 1)
@@ -346,7 +347,7 @@ Module Module1
                     ' Requires exactly one comma after Mem, not in first place. Anything after it
                     ' is replaced by the new answer.
                     If LKB > 1 And InStrRev(ChkStrings, ",") = LKB Then
-                        LUK = InStr(ChkStrings, "=")
+                        LUK = InStr(ChkStrings, "=") : If LUK > LKB Then LUK = 0
                         If LUK > 0 Then
                             Exp = TransForm(Left(ChkStrings, LUK - 1), " ", "", 1)
                             Dim Ans1 As String = TransForm(Mid(ChkStrings, LUK + 1, LKB - LUK - 1), " ", "", 1)
@@ -458,6 +459,17 @@ Module Module1
 
         Dim Err As Boolean = False
 
+        ' A bracket that never closes leaves no end to its term, and the answer can't be made.
+        If Len(TransForm(Ch, "(", "", 1)) <> Len(TransForm(Ch, ")", "", 1)) Or
+            Len(TransForm(Ch, "[", "", 1)) <> Len(TransForm(Ch, "]", "", 1)) Then
+            Console.ForegroundColor = ConsoleColor.Magenta
+            Console.Write("  Error: ")
+            Console.ForegroundColor = ConsoleColor.Yellow
+            Console.Write(DataFileName & " : " & Mem)
+            Console.ForegroundColor = ConsoleColor.Magenta
+            Console.WriteLine(" の方程式内に、" & vbCrLf & "括弧 ( ) [ ] が対になっていません。")
+            Err = True
+        End If
         Ch = TransForm(Ch, "[", "", 1)
         Ch = TransForm(Ch, "]", "", 1)
         Ch = TransForm(Ch, "(", "", 1)
@@ -630,9 +642,9 @@ Module Module1
                             Console.ReadLine()
                             End
                         End If
-                        LUK = InStr(ChkStrings, "=")
-                        ' Only signs before the first comma count, so a sign in an old answer is
-                        ' ignored.
+                        ' Only an =, > or < before the first comma counts, so one in an old answer
+                        ' is ignored.
+                        LUK = InStr(ChkStrings, "=") : If LUK > LKB1 Then LUK = 0
                         FutoNum1 = InStr(ChkStrings, ">") : If FutoNum1 > LKB1 Then FutoNum1 = 0
                         FutoNum2 = InStr(ChkStrings, "<") : If FutoNum2 > LKB1 Then FutoNum2 = 0
                         If FutoNum1 * FutoNum2 > 0 Then
@@ -640,6 +652,8 @@ Module Module1
                         Else
                             LUKNum = FutoNum1 + FutoNum2
                         End If
+                        ' A line with no < or > is no inequality, and is left out.
+                        If LUKNum = 0 Then Continue Do
 
                         If LUK = 0 Then
                             If FutoNum2 > 0 Then
@@ -696,6 +710,8 @@ Module Module1
         Exp = TransForm(Exp, "<", "", 1)
         Exp = TransForm(Exp, ">", "", 1)
         If MozisuHaf - 1 > Len(Exp) Then Call Errorhyoji(Mem, "不等号 > or < ", "が複数あります。") : Err = True
+        If Len(TransForm(Exp, "(", "", 1)) <> Len(TransForm(Exp, ")", "", 1)) Or
+            Len(TransForm(Exp, "[", "", 1)) <> Len(TransForm(Exp, "]", "", 1)) Then Call Errorhyoji(Mem, "括弧 ( ) [ ] ", "が対になっていません。") : Err = True
         Exp = TransForm(Exp, "[", "", 1)
         Exp = TransForm(Exp, "]", "", 1)
         Exp = TransForm(Exp, "(", "", 1)
@@ -1050,7 +1066,7 @@ Module Module1
             Do While start <> 0
                 ' "()" right after a group becomes a divisor of 1, as in "(x)()" to "(x)/1".
                 ' Anywhere else it becomes 0, as in "2+()" to "2+0".
-                If Mid(ss, start - 1, 1) = ")" Then
+                If start > 1 AndAlso Mid(ss, start - 1, 1) = ")" Then
                     ss = Left(ss, start - 1) & "/1" & Right(ss, Len(ss) - start - 1)
                 Else
                     ss = Left(ss, start - 1) & "0" & Right(ss, Len(ss) - start - 1)
@@ -1460,7 +1476,8 @@ dbend:  Return ss
     ''' <summary>
     ''' Works on full-width text, so signs and brackets are matched in their wide forms. The
     ''' positions are applied to the unconverted string, so they line up only while the conversion
-    ''' keeps the length. A sign counts as the end of a term only at bracket depth 0.
+    ''' keeps the length. A sign counts as the end of a term only at bracket depth 0, and a
+    ''' bracket left open runs the term to the end of the text.
     ''' </summary>
     Sub KouIchiJohoZen(Exp As String, ByRef mae As Integer, ByRef ushiro As Integer)
 
@@ -1474,7 +1491,7 @@ dbend:  Return ss
             Me6 = Mid(Exp, Index, 1)
             If Me6 = "（" Or Me6 = "［" Then hokan = hokan + 1
             If Me6 = "）" Or Me6 = "］" Then hokan = hokan - 1
-        Loop Until (Me6 = "＋" Or Me6 = "－" Or Index > Len(Exp)) And hokan = 0
+        Loop Until (Me6 = "＋" Or Me6 = "－") And hokan = 0 Or Index > Len(Exp)
         ushiro = Index - 1
 
     End Sub
