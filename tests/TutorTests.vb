@@ -36,13 +36,15 @@ Public Class TutorTests
 
     <Fact>
     Sub MultiplyingAFractionEquationThenCalculating()
-        Dim out = Session({"[1]に6をかける", "[3]を計算する", "不定", ""},
-                          {"R-f.txt", "1,x/2+y/3=2,3x+2y=12,(x,y)=T"})
+        Dim out = Session({"[1]に6をかける", "[3]を計算する", "不定", "", "不能", ""},
+                          {"R-f.txt", "1,x/2+y/3=2,3x+2y=12,(x,y)=T", "2,x+y=1,x+y=2,(x,y)=n"})
         Assert.Contains("　( ―＋― )×６ = ( ２ )×６   ・・・ [3]", out)
         Assert.Contains("[ 3 ]式を計算します。", out)
         Assert.Contains("　３χ＋２ｙ = １２   ・・・ [4]", out)
         Assert.Contains("　３χ＋２ｙ = １２   ・・・ [5]", out)
         Assert.Contains("そうです。不定です。", out)
+        ' A lowercase n in the problem file marks 不能 as well.
+        Assert.Contains("その通り。不能です。", out)
     End Sub
 
     <Fact>

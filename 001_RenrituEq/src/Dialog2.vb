@@ -154,7 +154,7 @@ Public Class Dialog2
     End Sub
 
     '↓依頼内容プルダウン指定変更時
-    Private Sub IraiNaiyoComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IraiNaiyoComboBox.SelectedIndexChanged
+    Private Sub IraiNaiyoComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IraiNaiyoComboBox.SelectedIndexChanged, IraiNaiyoComboBox.TextChanged
         IraiBunHyoji()
     End Sub
 

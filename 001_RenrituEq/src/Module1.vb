@@ -733,7 +733,8 @@ Module Module1
     ''' Takes a value from equation i and from the equation named in "S[n]". The value is the right
     ''' side's inner form when the left side starts with a letter, otherwise the left side's display
     ''' form. The pair "(a,b)" is compared, in either order, with the part of Answer(j) after "=".
-    ''' Which variable each value belongs to is not compared.
+    ''' Which variable each value belongs to is not compared. [n] must be an equation already
+    ''' made.
     ''' </summary>
     Function CompareAnswer(ByVal i As Integer, ByVal Comm As String, ByVal j As Integer) As Boolean
         Dim PAnswe, MemAnswer1, MemAnswer2 As String
@@ -747,7 +748,7 @@ Module Module1
             C = Right(C, Len(C) - 1)
         End If
         SikiNo = CInt(Val(Mid(Comm, 3, Len(Comm) - 3)))
-        If SikiNo > 0 Then
+        If SikiNo > 0 And SikiNo < MaxShikiNo Then
             PAnswe = MemLeftExp(SikiNo, 1)
             If Char.IsLetter(PAnswe) Then
                 PAnswe = MemRightExp(SikiNo, 2)
@@ -2062,10 +2063,10 @@ ExitDO:
                                 Answer(ProblemNo) = Answer(ProblemNo) & "," & CurrentField
                                 hanbetu = Right(Answer(ProblemNo), 1)
                                 ' An answer ending in T or N marks the system as 不定 or 不能. It is
-                                ' stored as that single letter, and the problem ends after field
+                                ' stored as that capital letter, and the problem ends after field
                                 ' 5.
                                 If hanbetu = "T" Or hanbetu = "t" Or hanbetu = "N" Or hanbetu = "n" Then
-                                    Answer(ProblemNo) = hanbetu
+                                    Answer(ProblemNo) = UCase(hanbetu)
                                     KigouSW = 1
                                     ProblemNo = ProblemNo + 1
                                     If ProblemNo <= ProbKazu Then
@@ -2116,6 +2117,7 @@ ExitWhile:
         Command = TransForm(Command, "おわり", "exit", 1)
         Command = TransForm(Command, "助さん", "sukesan", 1)
         Command = TransForm(Command, "すけさん", "sukesan", 1)
+        Command = TransForm(Command, "かくさん", "kakusan", 1)
         Command = TransForm(Command, "説明", "help", 1)
         Command = TransForm(Command, "せつめい", "help", 1)
         Command = TransForm(Command, "倍", "に*", 1) : Command = TransForm(Command, "ばい", "に*", 1)
@@ -2150,13 +2152,14 @@ ExitWhile:
         Command = TransForm(Command, "する", "", 1)
         Command = TransForm(Command, "ずる", "", 1)
         ' With the verb endings gone, the first kana left of each verb is turned into its operator
-        ' further down: "たす" → "た" → "+", "ひく" → "ひ" → "-".
+        ' further down: "たす" → "た" → "+", "ひく" → "ひ" → "-". "くわえる" is taken before its
+        ' "く" goes.
+        Command = TransForm(Command, "くわ", "+", 1)
         Command = TransForm(Command, "く", "", 1)
         Command = TransForm(Command, "す", "", 1)
         Command = TransForm(Command, "る", "", 1)
 
         Command = TransForm(Command, "掛け", "*", 1)
-        Command = TransForm(Command, "くわ", "+", 1)
         Command = TransForm(Command, "げん", "-", 1)
         Command = TransForm(Command, "じょう", "*", 1)
         Command = TransForm(Command, "かけ", "*", 1) : Command = TransForm(Command, "じょ", "/", 1)
