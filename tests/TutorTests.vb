@@ -63,6 +63,16 @@ Public Class TutorTests
     End Sub
 
     <Fact>
+    Sub ProblemsWithABracketLeftOpenAreReportedAndTheSessionGoesOn()
+        ' The first is skipped after its check; the second is shown with a note, and can be answered.
+        Dim out = Session({"", "不定", ""},
+                          {"R-o.txt", "1,2(x+1=5,x-y=0,(x,y)=(3,3)", "2,[2x+1/3=5,x+y=1,(x,y)=T"})
+        Assert.Contains("2(x+1 : 式の丸括弧 ( ) をチェックしてください。", out)
+        Assert.Contains("[2x+1/3 ：　式の設定をチェックしてください。", out)
+        Assert.Contains("そうです。不定です。", out)
+    End Sub
+
+    <Fact>
     Sub HelpHandsThePageToTheDesktopOpenerAndTheSessionGoesOn()
         ' xdg-open gives the page to the viewer named in BROWSER when the desktop names none.
         Environment.SetEnvironmentVariable("BROWSER", "sh viewer.sh")

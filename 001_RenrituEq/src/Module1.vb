@@ -2637,7 +2637,7 @@ ExitWhile:
 
             If BOXS = "（" Or BOXS = "［" Then a = a + 1
             If BOXS = "）" Or BOXS = "］" Then a = a - 1
-        Loop Until (BOXS = "＋" Or BOXS = "－" Or i > Len(Exp)) And a = 0
+        Loop Until (BOXS = "＋" Or BOXS = "－") And a = 0 Or i > Len(Exp)
         ushiro = i - 1
     End Sub
     ''' <summary>
