@@ -47,8 +47,6 @@ Module Module1
         Dim LKN, LKB, LUK As Integer
 
         OpenningRen()
-        Exp2 = ""
-        Mem2 = ""
         Mem = ""
         Ans1 = ""
         LKN = InStrRev(DataFileName, IO.Path.DirectorySeparatorChar)
@@ -80,7 +78,8 @@ Module Module1
                         ChkStrings = Right(ChkStrings, Len(ChkStrings) - LKB)
                         LKB = InStr(ChkStrings, ",")
                         LUK = InStr(ChkStrings, "=") : If LUK > LKB Then LUK = 0
-                        Exp2 = "" : Mem2 = ""
+                        Exp2 = ""
+                        Mem2 = ""
                         If LUK > 0 Then
                             Exp2 = TransForm(Left(ChkStrings, LUK - 1), " ", "", 1)
                             Mem2 = TransForm(Mid(ChkStrings, LUK + 1, LKB - LUK - 1), " ", "", 1)
