@@ -5,7 +5,7 @@ Public Class Dialog2
     Dim ShikiJyoshi1 As String
     Dim ShikiJyoshi2 As String
 
-    Private Sub Dialog1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub Dialog2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Left = DB2Left
         Me.Top = DB2Top
 
@@ -86,7 +86,7 @@ Public Class Dialog2
     ''' close. Only "OK" returns the composed sentence; "X" and "kakusan" return the hide command
     ''' "隠さん". クリア and Esc start no close, and leave ResultJudge at "kakusan".
     ''' </summary>
-    Private Sub Dialog1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub Dialog2_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         Select Case ResultJudge
             Case "OK"
 
@@ -116,7 +116,7 @@ Public Class Dialog2
     End Sub
 
     '↓式番号２テキスト入力時
-    Private Sub ComboBox2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShikiBanComboBox2.TextChanged
+    Private Sub ShikiBanComboBox2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShikiBanComboBox2.TextChanged
 
         ' The second equation number and the typed expression exclude each other; choosing one
         ' hides and empties the other.
@@ -158,7 +158,7 @@ Public Class Dialog2
         IraiBunHyoji()
     End Sub
 
-    Private Sub Dialog2_Load(ByVal Sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub SetTitle(ByVal Sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Text = "助さん"
     End Sub
 

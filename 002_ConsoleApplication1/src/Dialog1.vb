@@ -13,7 +13,7 @@ Public Class Dialog1
 
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, _
+    Private Sub OK_Button_Click(ByVal sender As System.Object, _
                               ByVal e As System.EventArgs) Handles OK_Button.Click
 
 
@@ -30,7 +30,7 @@ Public Class Dialog1
         End If
 
     End Sub
-    Private Sub Button2_Click(ByVal sender As System.Object, _
+    Private Sub Cancel_Button_Click(ByVal sender As System.Object, _
                           ByVal e As System.EventArgs) Handles Cancel_Button.Click
 
         ResultJudge = "X"    '他の場合
@@ -48,7 +48,7 @@ Public Class Dialog1
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub Dialog1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Me.Left = DB1Left
         Me.Top = DB1Top
@@ -98,7 +98,7 @@ Public Class Dialog1
     End Function
 
     ''' <summary>
-    ''' Closing is allowed only for "OK". "X", which Form1_Load sets as the default, ends the whole
+    ''' Closing is allowed only for "OK". "X", which Dialog1_Load sets as the default, ends the whole
     ''' program, so the title-bar close button also quits. Any other value keeps the dialog open.
     ''' </summary>
     Private Sub Dialog1_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
@@ -112,7 +112,7 @@ Public Class Dialog1
 
         End Select
     End Sub
-    Private Sub Dialog1_Load(ByVal Sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub SetTitle(ByVal Sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Me.Text = "　連立方程式の 式表示試験をする問題を選択してください"
 

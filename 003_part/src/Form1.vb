@@ -58,7 +58,7 @@ Public Class Form1
 
     End Function
 
-    Private Sub Dialog1_Closing(ByVal sender As Object, _
+    Private Sub Form1_Closing(ByVal sender As Object, _
     ByVal e As System.ComponentModel.CancelEventArgs) _
     Handles Me.Closing
 
@@ -88,7 +88,7 @@ Public Class Form1
         Console.WriteLine("See you Later !")
         End        '  ＦＯＲＭクローズしてから 終了させるとコードが実行されないので、このラインを移動できない。
     End Sub
-    Private Sub Dialog1_Load(ByVal Sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub SetTitle(ByVal Sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Text = "　" + "解答を作成するファイルを選んでください"
     End Sub
 
