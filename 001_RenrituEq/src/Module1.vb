@@ -27,15 +27,12 @@ Module Module1
     '      AttentColor : 注意色
     '      ResultColor : 解答色
     '      ErrorColor  ： エラー色　
-    Private Const MojiColor As Integer = 15
-    ''' <summary>
-    ''' These are ConsoleColor values: 15 White, 1 DarkBlue, 11 Cyan, 14 Yellow, 13 Magenta.
-    ''' </summary>
-    Private Const BackChColor As Integer = 1
-    Private Const PromptColor As Integer = 11
-    Private Const AttentColor As Integer = 14
-    Private Const ResultColor As Integer = 14
-    Private Const ErrorColor As Integer = 13
+    Private Const MojiColor As ConsoleColor = ConsoleColor.White
+    Private Const BackChColor As ConsoleColor = ConsoleColor.DarkBlue
+    Private Const PromptColor As ConsoleColor = ConsoleColor.Cyan
+    Private Const AttentColor As ConsoleColor = ConsoleColor.Yellow
+    Private Const ResultColor As ConsoleColor = ConsoleColor.Yellow
+    Private Const ErrorColor As ConsoleColor = ConsoleColor.Magenta
 
     '   DispCalkRoadHyoji：　デバッグ用   BunsuShikiTukuri()
     '   DispCalkRoadInner：　デバッグ用   ForIn(), BunsuShikiTukuri()

@@ -15,8 +15,8 @@ Partial Module Module1
     Const Tekazu As Integer = 60              ' 式の項の最大.
     Public DB1Top = 30, DB1Left = 400
     ' 色見表
-    Const MojiColor As Integer = 15, BackChColor As Integer = 1
-    Const PromptColor As Integer = 11, AttentColor As Integer = 14, ResultColor As Integer = 14, ErrorColor As Integer = 13
+    Const MojiColor As ConsoleColor = ConsoleColor.White, BackChColor As ConsoleColor = ConsoleColor.DarkBlue
+    Const PromptColor As ConsoleColor = ConsoleColor.Cyan, AttentColor As ConsoleColor = ConsoleColor.Yellow, ResultColor As ConsoleColor = ConsoleColor.Yellow, ErrorColor As ConsoleColor = ConsoleColor.Magenta
     ' 変数・配列　定義．
     Public EachTitle(ProbKazu + 1) As String
     ''' <summary>
