@@ -174,8 +174,8 @@ Module Module1
             ' Equations 1 and 2 are the problem itself, so the learner's first result becomes [3].
             Do
 
-                ' The warning comes 5 steps before the Tekazu limit of 30.
-                If MaxShikiNo = 25 Then
+                ' The warning comes 5 steps before the Tekazu limit.
+                If MaxShikiNo = Tekazu - 5 Then
                     Console.ForegroundColor = ConsoleColor.Yellow
                     Console.WriteLine("もう数回で依頼受付の予定の " & Tekazu & " 回を超えます。")
                     Console.WriteLine("　慌てさせて ごめんなさい。")
