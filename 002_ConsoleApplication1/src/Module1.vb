@@ -158,7 +158,6 @@ Partial Module Module1
             MyReader.SetDelimiters(",")
             Dim currentRow As String()
             Dim currentField As String
-            Dim index As String
 
             '  Loop until we hit the end of the file
             i = 1  ' Kazu
@@ -169,9 +168,8 @@ Partial Module Module1
                     currentRow = MyReader.ReadFields
                     icoma = 1
                     'Loop through each field in the line
-                    For Each index In currentRow
+                    For Each currentField In currentRow
 
-                        currentField = index
                         ' All half-width spaces are removed from every field before it is split.
                         currentField = TransForm(currentField, " ", "", 1)
                         Select Case icoma
@@ -291,13 +289,13 @@ PROBREAD_MAX:
     End Sub
 
     Function SyutudaiTest(ByVal MondaiNo As Integer) As Boolean
-        Dim tempBoolean1 As Boolean
-        tempBoolean1 = SubSyutudaiTest(ProblemExp(MondaiNo, 1, 1))
+        Dim SwSyu As Boolean
+        SwSyu = SubSyutudaiTest(ProblemExp(MondaiNo, 1, 1))
         ' And, not AndAlso, so every side is checked and warned about even after one fails.
-        tempBoolean1 = SubSyutudaiTest(ProblemExp(MondaiNo, 1, 2)) And tempBoolean1
-        tempBoolean1 = SubSyutudaiTest(ProblemExp(MondaiNo, 2, 1)) And tempBoolean1
-        tempBoolean1 = SubSyutudaiTest(ProblemExp(MondaiNo, 2, 2)) And tempBoolean1
-        SyutudaiTest = tempBoolean1
+        SwSyu = SubSyutudaiTest(ProblemExp(MondaiNo, 1, 2)) And SwSyu
+        SwSyu = SubSyutudaiTest(ProblemExp(MondaiNo, 2, 1)) And SwSyu
+        SwSyu = SubSyutudaiTest(ProblemExp(MondaiNo, 2, 2)) And SwSyu
+        SyutudaiTest = SwSyu
     End Function
     Function SubSyutudaiTest(ByVal Exp As String) As Boolean
         SubSyutudaiTest = True
