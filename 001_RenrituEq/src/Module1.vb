@@ -1888,52 +1888,52 @@ ExitDO:
     ''' fraction anywhere, each equation takes three rows.
     ''' </summary>
     Sub MondaiHyoji(ByVal i As Integer)
-        Dim ChRI_1, ChRI_2 As String
-        Dim JuusiRKazuLE, JuusiSKazuLE As Integer
+        Dim LeftExp1, RightExp1 As String
+        Dim LeftSlash1, RightSlash1 As Integer
 
-        Dim ChDL_1, ChDL_2 As String
-        Dim JuusiDLKazuLE, JuusiDSKazuLE As Integer
+        Dim LeftExp2, RightExp2 As String
+        Dim LeftSlash2, RightSlash2 As Integer
 
 
-        ChRI_1 = ProblemExp(i, 1, 1) : ChRI_2 = ProblemExp(i, 1, 2)
+        LeftExp1 = ProblemExp(i, 1, 1) : RightExp1 = ProblemExp(i, 1, 2)
 
-        Call HozonExp(1, ChRI_1, ChRI_2,
-            ChRI_1, ChRI_2) 'Display()使用
-        ChDL_1 = ProblemExp(i, 2, 1) : ChDL_2 = ProblemExp(i, 2, 2)
+        Call HozonExp(1, LeftExp1, RightExp1,
+            LeftExp1, RightExp1) 'Display()使用
+        LeftExp2 = ProblemExp(i, 2, 1) : RightExp2 = ProblemExp(i, 2, 2)
 
-        Call HozonExp(2, ChDL_1, ChDL_2,
-            ChDL_1, ChDL_2) 'Display()使用
+        Call HozonExp(2, LeftExp2, RightExp2,
+            LeftExp2, RightExp2) 'Display()使用
         Console.ForegroundColor = PromptColor
         Console.WriteLine(" 　〈 第 " & i & " 問 〉")
         Console.ForegroundColor = MojiColor
-        Dim Sign_1 As String = "", Shi_1 As String = "", ka_1 As String = ""
-        Dim Sign_2 As String = "", Shi_2 As String = "", ka_2 As String = ""
-        JuusiRKazuLE = JointHenS(ChRI_1, Sign_1, Shi_1, ka_1)
-        Dim Sign_3 As String = "", Shi_3 As String = "", Ka_3 As String = ""
-        Dim Sign_4 As String = "", Shi_4 As String = "", ka_4 As String = ""
-        JuusiSKazuLE = JointHenS(ChRI_2, Sign_3, Shi_3, Ka_3)
-        JuusiDLKazuLE = JointHenS(ChDL_1, Sign_2, Shi_2, ka_2)
-        JuusiDSKazuLE = JointHenS(ChDL_2, Sign_4, Shi_4, ka_4)
-        ShikiIchi(Sign_1, Shi_1, ka_1, Sign_2, Shi_2, ka_2)
-        ShikiIchi(Sign_3, Shi_3, Ka_3, Sign_4, Shi_4, ka_4)
+        Dim Shi_1 As String = "", Ka_1 As String = "", Bo_1 As String = ""
+        Dim Shi_2 As String = "", Ka_2 As String = "", Bo_2 As String = ""
+        LeftSlash1 = JointHenS(LeftExp1, Shi_1, Ka_1, Bo_1)
+        Dim Shi_3 As String = "", Ka_3 As String = "", Bo_3 As String = ""
+        Dim Shi_4 As String = "", Ka_4 As String = "", Bo_4 As String = ""
+        RightSlash1 = JointHenS(RightExp1, Shi_3, Ka_3, Bo_3)
+        LeftSlash2 = JointHenS(LeftExp2, Shi_2, Ka_2, Bo_2)
+        RightSlash2 = JointHenS(RightExp2, Shi_4, Ka_4, Bo_4)
+        ShikiIchi(Shi_1, Ka_1, Bo_1, Shi_2, Ka_2, Bo_2)
+        ShikiIchi(Shi_3, Ka_3, Bo_3, Shi_4, Ka_4, Bo_4)
 
         Console.ForegroundColor = MojiColor
-        If JuusiRKazuLE + JuusiSKazuLE = 0 And JuusiDLKazuLE + JuusiDSKazuLE = 0 Then
+        If LeftSlash1 + RightSlash1 = 0 And LeftSlash2 + RightSlash2 = 0 Then
 
             Console.WriteLine("  ／　")
-            Console.WriteLine("  | 　" & Shi_1 & " = " & Shi_3 & "   ・・・ [1]")
+            Console.WriteLine("  | 　" & Ka_1 & " = " & Ka_3 & "   ・・・ [1]")
             Console.WriteLine("  <")
-            Console.WriteLine("  | 　" & Shi_2 & " = " & Shi_4 & "   ・・・ [2]")
+            Console.WriteLine("  | 　" & Ka_2 & " = " & Ka_4 & "   ・・・ [2]")
             Console.WriteLine("  ＼　")
 
         Else
-            Console.WriteLine("  ／　" & Sign_1 & "   " & Sign_3)
-            Console.WriteLine("  | 　" & Shi_1 & " = " & Shi_3 & "   ・・・ [1]")
-            Console.WriteLine("  | 　" & ka_1 & "   " & Ka_3)
+            Console.WriteLine("  ／　" & Shi_1 & "   " & Shi_3)
+            Console.WriteLine("  | 　" & Ka_1 & " = " & Ka_3 & "   ・・・ [1]")
+            Console.WriteLine("  | 　" & Bo_1 & "   " & Bo_3)
             Console.WriteLine("  <")
-            Console.WriteLine("  | 　" & Sign_2 & "   " & Sign_4)
-            Console.WriteLine("  | 　" & Shi_2 & " = " & Shi_4 & "   ・・・ [2]")
-            Console.WriteLine("  ＼　" & ka_2 & "   " & Ka_4)
+            Console.WriteLine("  | 　" & Shi_2 & "   " & Shi_4)
+            Console.WriteLine("  | 　" & Ka_2 & " = " & Ka_4 & "   ・・・ [2]")
+            Console.WriteLine("  ＼　" & Bo_2 & "   " & Bo_4)
         End If
     End Sub
     ''' <summary>
@@ -2386,20 +2386,20 @@ ExitWhile:
     ''' Prints one equation labelled [i], in three rows when either side has a fraction.
     ''' </summary>
     Sub ShikiHyoji(ByVal i As Integer, ByVal LeftExp As String, ByVal RightExp As String)
-        Dim Sign_1 As String = "", Shi_1 As String = "", ka_1 As String = ""
-        Dim JuusiLE, JuusiRE As Integer
-        Dim Sign_2 As String = "", Shi_2 As String = "", ka_2 As String = ""
-        JuusiLE = JointHenS(LeftExp, Sign_1, Shi_1, ka_1)
+        Dim Shi_1 As String = "", Ka_1 As String = "", Bo_1 As String = ""
+        Dim LeftSlash, RightSlash As Integer
+        Dim Shi_2 As String = "", Ka_2 As String = "", Bo_2 As String = ""
+        LeftSlash = JointHenS(LeftExp, Shi_1, Ka_1, Bo_1)
 
-        JuusiRE = JointHenS(RightExp, Sign_2, Shi_2, ka_2)
+        RightSlash = JointHenS(RightExp, Shi_2, Ka_2, Bo_2)
         Console.ForegroundColor = MojiColor
         Console.WriteLine()
-        If JuusiLE + JuusiRE > 0 Then
-            Console.WriteLine("　" & Sign_1 & "   " & Sign_2)
-            Console.WriteLine("　" & Shi_1 & " = " & Shi_2 & "   ・・・ [" & i & "]")
-            Console.WriteLine("　" & ka_1 & "   " & ka_2)
+        If LeftSlash + RightSlash > 0 Then
+            Console.WriteLine("　" & Shi_1 & "   " & Shi_2)
+            Console.WriteLine("　" & Ka_1 & " = " & Ka_2 & "   ・・・ [" & i & "]")
+            Console.WriteLine("　" & Bo_1 & "   " & Bo_2)
         Else
-            Console.WriteLine("　" & Shi_1 & " = " & Shi_2 & "   ・・・ [" & i & "]")
+            Console.WriteLine("　" & Ka_1 & " = " & Ka_2 & "   ・・・ [" & i & "]")
         End If
     End Sub
     ''' <summary>
