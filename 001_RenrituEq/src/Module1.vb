@@ -1597,7 +1597,7 @@ ExitDO:
         Dim PN As Integer, i, j As Integer
         Dim BN, BC, SN As String
         Dim SC As String
-        Dim Plusmus, mSlash, Kobai As Long
+        Dim Bunshi, Bunbo, Kouyaku As Long
         Dim OldN(100, 4) As String
         SN = "" : SC = "" : BC = "" : BN = ""
         ss = ss & "+"
@@ -1620,12 +1620,12 @@ ExitDO:
                     Exit Do
                 End If
                 If OldN(PN, 2) = SC And OldN(PN, 4) = BC Then
-                    Plusmus = CLng(Val(SN) * Val(OldN(PN, 3)) +
+                    Bunshi = CLng(Val(SN) * Val(OldN(PN, 3)) +
                             Val(BN) * Val(OldN(PN, 1)))
-                    mSlash = CLng(Val(BN) * Val(OldN(PN, 3)))
-                    Kobai = GCM(Math.Abs(Plusmus), Math.Abs(mSlash))
-                    OldN(PN, 1) = TransForm(Str(Plusmus / Kobai), " ", "", 1)
-                    OldN(PN, 3) = TransForm(Str(mSlash / Kobai), " ", "", 1)
+                    Bunbo = CLng(Val(BN) * Val(OldN(PN, 3)))
+                    Kouyaku = GCM(Math.Abs(Bunshi), Math.Abs(Bunbo))
+                    OldN(PN, 1) = TransForm(Str(Bunshi / Kouyaku), " ", "", 1)
+                    OldN(PN, 3) = TransForm(Str(Bunbo / Kouyaku), " ", "", 1)
                     Exit Do
                 End If
                 PN = PN + 1

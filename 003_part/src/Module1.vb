@@ -1284,16 +1284,16 @@ dbend:  Return ss
     End Function
     Function Calk_DouruiKou(ss As String) As String
 
-        Dim BN, BC, PMH, PMT As String
+        Dim SN, SC, BN, BC As String
         Dim Lnk, ushiro As Integer
-        Dim k1 As Long
+        Dim Bunshi As Long
         ' One row per distinct pair of numerator letters and denominator letters. Column 1 is the
         ' numerator coefficient, 2 the numerator letters, 3 the denominator coefficient and 4 the
         ' denominator letters. "Null" marks the first unused row, so rows 1 to 100 are all there
         ' is. Rows keep the order in which terms first appear, and later code reads terms in that
         ' order.
         Dim HK(100, 4) As String
-        BN = "" : BC = "" : PMH = "" : PMT = ""
+        SN = "" : SC = "" : BN = "" : BC = ""
         ss = ss & "+"
         For Lnk = 1 To 100
             HK(Lnk, 1) = "Null"
@@ -1302,24 +1302,24 @@ dbend:  Return ss
         Do
             ushiro = InStr(Lnk + 1, ss, "+")
             If ushiro = 0 Then Exit Do
-            Bunkatsu(Mid(ss, Lnk + 1, ushiro - Lnk - 1), BN, BC, PMH, PMT)
+            Bunkatsu(Mid(ss, Lnk + 1, ushiro - Lnk - 1), SN, SC, BN, BC)
             Lnk = 1
             Do
                 If HK(Lnk, 1) = "Null" Then
-                    HK(Lnk, 1) = BN : HK(Lnk, 3) = PMH
-                    HK(Lnk, 2) = BC : HK(Lnk, 4) = PMT
+                    HK(Lnk, 1) = SN : HK(Lnk, 3) = BN
+                    HK(Lnk, 2) = SC : HK(Lnk, 4) = BC
                     Exit Do
                 End If
-                If HK(Lnk, 2) = BC And HK(Lnk, 4) = PMT Then
+                If HK(Lnk, 2) = SC And HK(Lnk, 4) = BC Then
                     ' Adds a/b + c/d as (ad+cb)/(bd) and reduces the result. Example: 1/2 + 1/3
-                    ' gives k1=5 and k2=6, so 5/6, while x/2 + x/2 gives 4/4, which reduces to
-                    ' 1/1. A zero k1 makes GCM return 1, so the row keeps "0" and is dropped when
-                    ' the result is rebuilt.
-                    k1 = Val(BN) * Val(HK(Lnk, 3)) + Val(PMH) * Val(HK(Lnk, 1))
-                    Dim k2 As Long = Val(PMH) * Val(HK(Lnk, 3))    ' 係数を 乗じる
-                    Dim k3 As Long = GCM(Math.Abs(k1), Math.Abs(k2))
-                    HK(Lnk, 1) = TransForm(Str(k1 / k3), " ", "", 1)
-                    HK(Lnk, 3) = TransForm(Str(k2 / k3), " ", "", 1)
+                    ' gives Bunshi=5 and Bunbo=6, so 5/6, while x/2 + x/2 gives 4/4, which reduces
+                    ' to 1/1. A zero Bunshi makes GCM return 1, so the row keeps "0" and is dropped
+                    ' when the result is rebuilt.
+                    Bunshi = Val(SN) * Val(HK(Lnk, 3)) + Val(BN) * Val(HK(Lnk, 1))
+                    Dim Bunbo As Long = Val(BN) * Val(HK(Lnk, 3))    ' 係数を 乗じる
+                    Dim Kouyaku As Long = GCM(Math.Abs(Bunshi), Math.Abs(Bunbo))
+                    HK(Lnk, 1) = TransForm(Str(Bunshi / Kouyaku), " ", "", 1)
+                    HK(Lnk, 3) = TransForm(Str(Bunbo / Kouyaku), " ", "", 1)
                     Exit Do
                 End If
                 Lnk = Lnk + 1
