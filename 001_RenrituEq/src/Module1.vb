@@ -1307,11 +1307,11 @@ TestEnd:
     ''' </summary>
     Function TransDoubleDenomi(ByVal ss As String) As String
         Dim i, j, k, Fukasa As Integer
-        Dim PalLE, RokuLE, temLE, BunshiLE As String
+        Dim Jyosu, PrevSs, Keisu, KeisuBunshi As String
         Dim NanaLE, SichiLE As Integer
         Dim Moji As String
         Do
-            RokuLE = ss
+            PrevSs = ss
             i = InStr(ss, ")/")
             If i <= 0 Then Exit Do
 
@@ -1323,7 +1323,7 @@ TestEnd:
             Else
                 k = Math.Min(NanaLE, SichiLE)
             End If
-            PalLE = Mid(ss, i + 2, k - i - 2)
+            Jyosu = Mid(ss, i + 2, k - i - 2)
 
             '                 分子の括弧の始まりの検知
             j = i - 1
@@ -1344,21 +1344,21 @@ TestEnd:
                 If NanaLE = 0 Then Exit Do
             Loop
 
-            temLE = Mid(ss, NanaLE, j - NanaLE + 1)
+            Keisu = Mid(ss, NanaLE, j - NanaLE + 1)
             '                分子が分数のときの処理
-            SichiLE = InStr(temLE, "/")
+            SichiLE = InStr(Keisu, "/")
             If SichiLE > 0 Then
-                BunshiLE = Left(temLE, SichiLE)
-                Dim temInt As Integer = CInt(Val(Right(temLE, Len(temLE) - SichiLE)))
-                Dim PalInt As Integer = CInt(Val(PalLE))
+                KeisuBunshi = Left(Keisu, SichiLE)
+                Dim KeisuBunbo As Integer = CInt(Val(Right(Keisu, Len(Keisu) - SichiLE)))
+                Dim JyosuInt As Integer = CInt(Val(Jyosu))
                 ' Str gives positive numbers a leading space; it is removed on the next line.
-                ss = Left(ss, NanaLE - 1) & BunshiLE &
-                        Str(temInt * PalInt) & Mid(ss, j + 1, i - j) &
+                ss = Left(ss, NanaLE - 1) & KeisuBunshi &
+                        Str(KeisuBunbo * JyosuInt) & Mid(ss, j + 1, i - j) &
                         Right(ss, Len(ss) - k + 1)
                 ss = TransForm(ss, " ", "", 1)
             End If
 
-        Loop Until ss = RokuLE
+        Loop Until ss = PrevSs
         TransDoubleDenomi = ss
     End Function
     ''' <summary>

@@ -1013,17 +1013,17 @@ Module Module1
     End Function
     Function TransDoubleDenomi(ss As String) As String
         '  (aBCD/EFG)/HIJ  を  (aBCD)/(EFG HIJ) に変換 
-        Dim Index, S_Lk, En, Lk, Maelink, ushclnk, hok As Integer
-        Dim DKK, ShiKo_haf, ChkStrings, hokl As String
+        Dim Index, S_Lk, En, Lk, Maelink, KeisuMae, hok As Integer
+        Dim PrevSs, Keisu, Jyosu, KeisuBunshi As String
 
         Do
-            DKK = ss
+            PrevSs = ss
             S_Lk = InStr(ss, ")/")
             If S_Lk > 0 Then
                 Index = InStr(S_Lk + 2, ss, ")")
                 hok = InStr(S_Lk + 2, ss, "+")
                 If Index = 0 Or hok = 0 Then En = Index + hok Else En = Math.Min(Index, hok)
-                ChkStrings = Mid(ss, S_Lk + 2, En - S_Lk - 2)
+                Jyosu = Mid(ss, S_Lk + 2, En - S_Lk - 2)
                 Lk = S_Lk - 1
                 Maelink = -1
                 Do
@@ -1033,25 +1033,25 @@ Module Module1
                     End Select
                     Lk = Lk - 1
                 Loop Until Maelink = 0
-                ushclnk = Lk
-                While Mid(ss, ushclnk, 1) <> "+"
-                    ushclnk = ushclnk - 1 : If ushclnk = 0 Then Exit While
+                KeisuMae = Lk
+                While Mid(ss, KeisuMae, 1) <> "+"
+                    KeisuMae = KeisuMae - 1 : If KeisuMae = 0 Then Exit While
                 End While
-                ShiKo_haf = Mid(ss, ushclnk, Lk - ushclnk + 1)
-                hok = InStr(ShiKo_haf, "/")
+                Keisu = Mid(ss, KeisuMae, Lk - KeisuMae + 1)
+                hok = InStr(Keisu, "/")
                 If hok > 0 Then
-                    hokl = Left(ShiKo_haf, hok)
-                    Index = Val(Right(ShiKo_haf, Len(ShiKo_haf) - hok))
-                    Maelink = Val(ChkStrings)
+                    KeisuBunshi = Left(Keisu, hok)
+                    Index = Val(Right(Keisu, Len(Keisu) - hok))
+                    Maelink = Val(Jyosu)
                     ' Multiplies the group's outside divisor into the coefficient's denominator.
                     ' Example: "(+2/1(+x/1+1/1)/3)" becomes "(+2/3(+x/1+1/1))". Each pass handles
                     ' the first ")/" only, and the loop stops on the first pass that changes
                     ' nothing.
-                    ss = Left(ss, ushclnk - 1) & hokl & Str(Index * Maelink) & Mid(ss, Lk + 1, S_Lk - Lk) & Right(ss, Len(ss) - En + 1)
+                    ss = Left(ss, KeisuMae - 1) & KeisuBunshi & Str(Index * Maelink) & Mid(ss, Lk + 1, S_Lk - Lk) & Right(ss, Len(ss) - En + 1)
                     ss = TransForm(ss, " ", "", 1)
                 End If
             End If
-        Loop Until ss = DKK
+        Loop Until ss = PrevSs
         TransDoubleDenomi = ss
 
     End Function
