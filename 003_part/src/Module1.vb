@@ -27,7 +27,7 @@ Module Module1
 
 #Region "連立二元一次方程式 の依頼受くん"
     Sub OpenningRen()
-        Dim Fprm1 As Object = New Form1
+        Dim DB As Object = New Form1
         System.Console.Title = "連立二元一次方程式 の 依頼 受 くん V1.01"
         Console.WriteLine()
         Console.WriteLine("  ○ ○ ○ ○ ○ ○ ○ ○ ○ ○ ○")
@@ -37,7 +37,7 @@ Module Module1
         Console.WriteLine("○          2018.4   Ver 1.01  　 ○")
         Console.WriteLine(" ○                              ○")
         Console.Write("  ○ ○ ○ ○ ○ ○ ○ ○ ○ ○ ○")
-        Fprm1.showdialog()
+        DB.showdialog()
         Console.BackgroundColor = ConsoleColor.Black
         Console.ForegroundColor = ConsoleColor.White
         Console.Clear()
@@ -148,7 +148,7 @@ Module Module1
     Function MakeAnswerRen(LExp1 As String, RExp1 As String, LExp2 As String, RExp2 As String) As String
 
         Dim ChkS1, ChkS2, BunSi1, BunSi2, PMH1, PMH2 As String
-        Dim i, Cou, P1, P2, P3, GYK As Integer
+        Dim i, Kouyaku, P1, P2, P3, TmpKei As Integer
         Dim KeiK(3), KeiL(3) As Integer
         Dim aA(3), aC(3) As String
 
@@ -163,14 +163,14 @@ Module Module1
             ' A term with a coefficient but no letter is the constant, so it is moved into slot 3,
             ' where Cramer's rule expects it.
             If KeiK(i) <> 0 And aA(i) = "" Then
-                GYK = KeiK(3) : PMH1 = aA(3)
+                TmpKei = KeiK(3) : PMH1 = aA(3)
                 KeiK(3) = KeiK(i) : aA(3) = aA(i)
-                KeiK(i) = GYK : aA(i) = PMH1
+                KeiK(i) = TmpKei : aA(i) = PMH1
             End If
             If KeiL(i) <> 0 And aC(i) = "" Then
-                GYK = KeiL(3) : PMH1 = aC(3)
+                TmpKei = KeiL(3) : PMH1 = aC(3)
                 KeiL(3) = KeiL(i) : aC(3) = aC(i)
-                KeiL(i) = GYK : aC(i) = PMH1
+                KeiL(i) = TmpKei : aC(i) = PMH1
             End If
         Next
 
@@ -179,21 +179,21 @@ Module Module1
         ' These swaps reorder only equation 2, aiming for the same letter in the same slot of both
         ' equations so matching coefficients pair up.
         If aA(1) <> aC(1) And aA(1) <> "" And aC(1) <> "" Then
-            GYK = KeiL(2) : PMH1 = aC(2)
+            TmpKei = KeiL(2) : PMH1 = aC(2)
             KeiL(2) = KeiL(1) : aC(2) = aC(1)
-            KeiL(1) = GYK : aC(1) = PMH1
+            KeiL(1) = TmpKei : aC(1) = PMH1
         End If
         Console.WriteLine("2K " & KeiK(1) & " " & aA(1) & " : " & KeiK(2) & " " & aA(2) & " : " & KeiK(3) & " " & aA(3))
         Console.WriteLine("2L " & KeiL(1) & " " & aC(1) & " : " & KeiL(2) & " " & aC(2) & " : " & KeiL(3) & " " & aC(3))
         If aA(1) <> aC(1) And KeiK(2) = 0 And KeiL(2) = 0 Then
-            GYK = KeiL(2) : PMH1 = aC(2)
+            TmpKei = KeiL(2) : PMH1 = aC(2)
             KeiL(2) = KeiL(1) : aC(2) = aC(1)
-            KeiL(1) = GYK : aC(1) = PMH1
+            KeiL(1) = TmpKei : aC(1) = PMH1
         End If
         If KeiK(1) = 0 And KeiL(1) = 0 And aA(2) <> aC(2) Then
-            GYK = KeiL(2) : PMH1 = aC(2)
+            TmpKei = KeiL(2) : PMH1 = aC(2)
             KeiL(2) = KeiL(1) : aC(2) = aC(1)
-            KeiL(1) = GYK : aC(1) = PMH1
+            KeiL(1) = TmpKei : aC(1) = PMH1
         End If
         Console.WriteLine("3K " & KeiK(1) & " " & aA(1) & " : " & KeiK(2) & " " & aA(2) & " : " & KeiK(3) & " " & aA(3))
         Console.WriteLine("3L " & KeiL(1) & " " & aC(1) & " : " & KeiL(2) & " " & aC(2) & " : " & KeiL(3) & " " & aC(3))
@@ -221,19 +221,19 @@ Module Module1
             If P1 < 0 Then  ' 分母は絶えず正
                 P2 = -1 * P2 : P3 = -1 * P3 : P1 = Math.Abs(P1)
             End If
-            Cou = GCM(P1, Math.Abs(P2))
+            Kouyaku = GCM(P1, Math.Abs(P2))
             ' GCM returns 1 for zero, so a zero numerator needs its own test to print plain 0.
-            ' Example: P1=4 and P2=6 give Cou 2 and "3/2".
-            If Cou = P1 Or P2 = 0 Then
-                BunSi1 = P2 / Cou
+            ' Example: P1=4 and P2=6 give Kouyaku 2 and "3/2".
+            If Kouyaku = P1 Or P2 = 0 Then
+                BunSi1 = P2 / Kouyaku
             Else
-                BunSi1 = (P2 / Cou) & "/" & (P1 / Cou)
+                BunSi1 = (P2 / Kouyaku) & "/" & (P1 / Kouyaku)
             End If
-            Cou = GCM(P1, Math.Abs(P3))
-            If Cou = P1 Or P3 = 0 Then
-                BunSi2 = P3 / Cou
+            Kouyaku = GCM(P1, Math.Abs(P3))
+            If Kouyaku = P1 Or P3 = 0 Then
+                BunSi2 = P3 / Kouyaku
             Else
-                BunSi2 = (P3 / Cou) & "/" & (P1 / Cou)
+                BunSi2 = (P3 / Kouyaku) & "/" & (P1 / Kouyaku)
             End If
             MakeAnswerRen = "(" & PMH1 & "," & PMH2 & ")=(" &
                             BunSi1 & "," &
@@ -299,7 +299,7 @@ Module Module1
 
 #Region "一元一次方程式 の依頼受くん"
     Sub OpenningIchi()
-        Dim Flrm1 As Object = New Form1
+        Dim DB As Object = New Form1
         System.Console.Title = "一元一次方程式 の 依頼 受 くん V2.01"
         Console.WriteLine()
         Console.WriteLine("  ○ ○ ○ ○ ○ ○ ○ ○ ○ ○ ○")
@@ -309,7 +309,7 @@ Module Module1
         Console.WriteLine(" ○          2018.4   Ver 2.01   ○")
         Console.WriteLine(" ○                              ○")
         Console.Write("  ○ ○ ○ ○ ○ ○ ○ ○ ○ ○ ○")
-        Flrm1.showdialog()
+        DB.showdialog()
         Console.BackgroundColor = ConsoleColor.Black
         Console.ForegroundColor = ConsoleColor.White
         Console.Clear()
@@ -504,7 +504,7 @@ Module Module1
     End Function
     Function MakeAnswerLin(LExp As String, RExp As String) As String
 
-        Dim mae, moto, BKK1, Kei1, Kei2, Fby, LKR, LLo As Integer
+        Dim mae, moto, BKK1, Kei1, Kei2, Fby, LKR, Kouyaku As Integer
         Dim IchiJo, UK, RKR, MH1, MH2, MT1, MT2 As String
         Dim MH3, MH4, LKK As String
 
@@ -538,9 +538,9 @@ Module Module1
             ' The variable equals -(constant)/(coefficient), so equal signs give a negative
             ' answer. Example: x/2+1/3 gives numerator 1·2 and denominator 1·3, so "x=-2/3".
             If MH3 = MT2 Then MT1 = "-" Else MT1 = ""
-            LLo = GCM(mae * Fby, moto * Kei2)
-            Kei2 = (Kei2 * moto) / LLo
-            Fby = (mae * Fby) / LLo
+            Kouyaku = GCM(mae * Fby, moto * Kei2)
+            Kei2 = (Kei2 * moto) / Kouyaku
+            Fby = (mae * Fby) / Kouyaku
             MH1 = MH4 & "=" & MT1 & Str(Kei2)
             LKK = TransForm(MH1, " ", "", 1)
             If Fby > 1 Then
@@ -591,7 +591,7 @@ Module Module1
 
 #Region "不等式 の依頼受くん"
     Sub OpenningFuto()
-        Dim Fprm1 As Object = New Form1
+        Dim DB As Object = New Form1
         System.Console.Title = "不等式 の 依頼 受 くん V1.00"
         Console.WriteLine()
         Console.WriteLine("  ○ ○ ○ ○ ○ ○ ○ ○ ○ ○ ○")
@@ -601,7 +601,7 @@ Module Module1
         Console.WriteLine(" ○          2018.4   Ver 1.00   ○")
         Console.WriteLine(" ○                              ○")
         Console.Write("  ○ ○ ○ ○ ○ ○ ○ ○ ○ ○ ○")
-        Fprm1.showdialog()
+        DB.showdialog()
         Console.BackgroundColor = ConsoleColor.Black
         Console.ForegroundColor = ConsoleColor.White
         Console.Clear()
@@ -749,7 +749,7 @@ Module Module1
     End Sub
     Function MakeAnswerFuto(LExp As String, RExp As String, Relation As String) As String
 
-        Dim mae, moto, BKK1, Kei1, Kei2, Fby, LKR, QWK As Integer
+        Dim mae, moto, BKK1, Kei1, Kei2, Fby, LKR, Kouyaku As Integer
         Dim IchiJo, UK, RKR, MH1, MH2, MT1, MT2 As String
         Dim MH3, MH4, LKK As String
 
@@ -798,9 +798,9 @@ Module Module1
                 LKK = MH4 & ModoshiFutogo(Relation) & "0"
             Else
                 If MH3 = MT2 Then MT1 = "-" Else MT1 = ""
-                QWK = GCM(mae * Fby, moto * Kei2)
-                Kei2 = (Kei2 * moto) / QWK
-                Fby = (mae * Fby) / QWK
+                Kouyaku = GCM(mae * Fby, moto * Kei2)
+                Kei2 = (Kei2 * moto) / Kouyaku
+                Fby = (mae * Fby) / Kouyaku
                 ' Dividing by a negative coefficient reverses the relation. Example: -2x>4
                 ' simplifies to "-2x-4", which gives 4/2, reduced to 2, with the relation flipped,
                 ' so "x<-2".
