@@ -2471,136 +2471,136 @@ ExitWhile:
     ''' </summary>
     Function BunsuShikiTukuri(ByRef MainExp As String, ByRef Shi As String,
                 ByRef Ka As String, ByRef Bo As String)
-        Dim kakko, ChS, ChB As String
-        Dim ka1 As Integer
-        Dim ibo1, ibo2, ibo3, ipm, iMmc, iUmc As Integer
-        Dim KouOwari, ShinkaNaiBuOwari As Integer
+        Dim NewExp, ChS, ChB As String
+        Dim KinouKakko_mae As Integer
+        Dim iMkc, islash, iUbc, ipm, iMmc, iUmc As Integer
+        Dim s_ushi, s_mae As Integer
         BunsuShikiTukuri = 1
         Do Until MainExp = ""
 
-            Call KouIchiJohoZen(MainExp, ShinkaNaiBuOwari, KouOwari)   '項の符号の有無と項の終わりの位置
-            If ShinkaNaiBuOwari = 0 Then        ' 項の先頭に符号がない
-                kakko = Left(MainExp, KouOwari)
-                MainExp = Right(MainExp, Len(MainExp) - KouOwari)
+            Call KouIchiJohoZen(MainExp, s_mae, s_ushi)   '項の符号の有無と項の終わりの位置
+            If s_mae = 0 Then        ' 項の先頭に符号がない
+                NewExp = Left(MainExp, s_ushi)
+                MainExp = Right(MainExp, Len(MainExp) - s_ushi)
             Else                                ' 項の先頭が符号
-                kakko = Left(MainExp, ShinkaNaiBuOwari)
+                NewExp = Left(MainExp, s_mae)
                 MainExp = Right(MainExp, Len(MainExp) - 1)
             End If
 
             '   分数の有無をチェック
-            If InStr(kakko, "／", CompareMethod.Binary) = 0 Then
-                If DispCalkRoadHyoji Then Console.WriteLine("<<1>> " & kakko)
-                Call PartsBunsu(kakko, Shi, Ka, Bo) : kakko = ""
+            If InStr(NewExp, "／", CompareMethod.Binary) = 0 Then
+                If DispCalkRoadHyoji Then Console.WriteLine("<<1>> " & NewExp)
+                Call PartsBunsu(NewExp, Shi, Ka, Bo) : NewExp = ""
                 BunsuShikiTukuri = 0
             End If
 
             '    掛け算の算式内分数(４＊(χ+2)/3)で該当するものが有れば順番に作成
-            Call IchiJoHoZen(kakko, ibo2, ibo1, ibo3, ipm)
-            Call KawatoriZen(kakko, iMmc, iUmc)
-            If kakko <> "" And ibo2 > 0 And iMmc = iUmc And _
-                ibo1 = ibo3 Then
-                If DispCalkRoadHyoji Then Console.WriteLine("<<2>> " & kakko)
-                kakko = TransForm(kakko, "［", "", 1)
-                kakko = TransForm(kakko, "］", "", 1)
-                Call IchiJoHoZen(kakko, ibo2, ibo1, ibo3, ipm)
-                Call PartsBunsu(Left(kakko, ibo2 - 1), _
-                Right(kakko, Len(kakko) - ibo2), Shi, Ka, Bo)
-                kakko = ""
+            Call IchiJoHoZen(NewExp, islash, iMkc, iUbc, ipm)
+            Call KawatoriZen(NewExp, iMmc, iUmc)
+            If NewExp <> "" And islash > 0 And iMmc = iUmc And _
+                iMkc = iUbc Then
+                If DispCalkRoadHyoji Then Console.WriteLine("<<2>> " & NewExp)
+                NewExp = TransForm(NewExp, "［", "", 1)
+                NewExp = TransForm(NewExp, "］", "", 1)
+                Call IchiJoHoZen(NewExp, islash, iMkc, iUbc, ipm)
+                Call PartsBunsu(Left(NewExp, islash - 1), _
+                Right(NewExp, Len(NewExp) - islash), Shi, Ka, Bo)
+                NewExp = ""
             End If
             '    掛け算内分数 [(χ+2)] * (χ+λ)/S 該当するものに順番に作成
-            If 0 < iMmc And iUmc + 1 = ibo2 And ibo1 = ibo3 Then
-                If DispCalkRoadHyoji Then Console.WriteLine("<<2>>-<<3>> " & kakko)
-                kakko = Left(kakko, iMmc - 1) & "［（" & _
-                    Mid(kakko, iMmc + 1, iUmc - iMmc - 1) & "）］" & _
-                    Right(kakko, Len(kakko) - iUmc)
-                Call IchiJoHoZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), ibo2, ibo1, ibo3, ipm)
-                Call KawatoriZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), iMmc, iUmc)
+            If 0 < iMmc And iUmc + 1 = islash And iMkc = iUbc Then
+                If DispCalkRoadHyoji Then Console.WriteLine("<<2>>-<<3>> " & NewExp)
+                NewExp = Left(NewExp, iMmc - 1) & "［（" & _
+                    Mid(NewExp, iMmc + 1, iUmc - iMmc - 1) & "）］" & _
+                    Right(NewExp, Len(NewExp) - iUmc)
+                Call IchiJoHoZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), islash, iMkc, iUbc, ipm)
+                Call KawatoriZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), iMmc, iUmc)
             End If
             '    内分数 [(χ+2)] * (χ+λ)/S 該当するものに順番に作成
-            If kakko <> "" And ibo2 > 0 And 0 < ibo1 And _
-                ibo1 < iMmc And iUmc < ibo3 And ibo3 + 1 = ibo2 Then
-                If DispCalkRoadHyoji Then Console.WriteLine("<<3>> " & kakko)
-                kakko = TransForm(kakko, "［", "", 1)
-                kakko = TransForm(kakko, "］", "", 1)
-                Call IchiJoHoZen(kakko, ibo2, ibo1, ibo3, ipm)
-                Call PartsBunsu(Left(kakko, ibo2 - 1), _
-                Right(kakko, Len(kakko) - ibo2), Shi, Ka, Bo)
-                kakko = ""
+            If NewExp <> "" And islash > 0 And 0 < iMkc And _
+                iMkc < iMmc And iUmc < iUbc And iUbc + 1 = islash Then
+                If DispCalkRoadHyoji Then Console.WriteLine("<<3>> " & NewExp)
+                NewExp = TransForm(NewExp, "［", "", 1)
+                NewExp = TransForm(NewExp, "］", "", 1)
+                Call IchiJoHoZen(NewExp, islash, iMkc, iUbc, ipm)
+                Call PartsBunsu(Left(NewExp, islash - 1), _
+                Right(NewExp, Len(NewExp) - islash), Shi, Ka, Bo)
+                NewExp = ""
             End If
 
             '   分数の場合の処理
-            If kakko <> "" And ibo2 > 0 And iMmc = iUmc And 0 < ibo1 And _
-                ibo3 + 1 = ibo2 Then
-                If ibo1 > 1 Then
-                    If DispCalkRoadInner Then Console.WriteLine("((5)) a[bx+cy]/d:" & kakko)
-                    kakko = "［" & Left(kakko, ibo1 - 1) & "（" & _
-                        Mid(kakko, ibo1 + 1, ibo3 - ibo1 - 1) & "）］" & _
-                        Right(kakko, Len(kakko) - ibo3)
+            If NewExp <> "" And islash > 0 And iMmc = iUmc And 0 < iMkc And _
+                iUbc + 1 = islash Then
+                If iMkc > 1 Then
+                    If DispCalkRoadInner Then Console.WriteLine("((5)) a[bx+cy]/d:" & NewExp)
+                    NewExp = "［" & Left(NewExp, iMkc - 1) & "（" & _
+                        Mid(NewExp, iMkc + 1, iUbc - iMkc - 1) & "）］" & _
+                        Right(NewExp, Len(NewExp) - iUbc)
                 End If
-                If DispCalkRoadHyoji Then Console.WriteLine("<<4>> " & kakko)
-                Call IchiJoHoZen(kakko, ibo2, ibo1, ibo3, ipm)
-                Call KawatoriZen(kakko, iMmc, iUmc)
-                ChS = Mid(kakko, 2, ibo3 - 2)
+                If DispCalkRoadHyoji Then Console.WriteLine("<<4>> " & NewExp)
+                Call IchiJoHoZen(NewExp, islash, iMkc, iUbc, ipm)
+                Call KawatoriZen(NewExp, iMmc, iUmc)
+                ChS = Mid(NewExp, 2, iUbc - 2)
                 ChS = TransForm(ChS, "［", "（", 1)
                 ChS = TransForm(ChS, "］", "）", 1)
                 Call PartsBunsu(ChS, _
-                        Right(kakko, Len(kakko) - ibo2), Shi, Ka, Bo)
-                kakko = ""
+                        Right(NewExp, Len(NewExp) - islash), Shi, Ka, Bo)
+                NewExp = ""
             End If
 
             '   かっこの外に文字がある場合
-            If kakko <> "" And ibo2 > 0 And iMmc = iUmc And _
-                0 < ibo1 And ibo1 < ibo3 And ibo3 + 1 < ibo2 Then
-                If DispCalkRoadHyoji Then Console.WriteLine("<<5>> " & kakko)
-                Call PartsBunsu(Mid(kakko, ibo1 + 1, ibo3 - ibo1 - 1), _
-                    Right(kakko, Len(kakko) - ibo2), Shi, Ka, Bo)
-                Call PartsBunsu(Mid(kakko, ibo3 + 1, ibo2 - ibo3 - 1), _
+            If NewExp <> "" And islash > 0 And iMmc = iUmc And _
+                0 < iMkc And iMkc < iUbc And iUbc + 1 < islash Then
+                If DispCalkRoadHyoji Then Console.WriteLine("<<5>> " & NewExp)
+                Call PartsBunsu(Mid(NewExp, iMkc + 1, iUbc - iMkc - 1), _
+                    Right(NewExp, Len(NewExp) - islash), Shi, Ka, Bo)
+                Call PartsBunsu(Mid(NewExp, iUbc + 1, islash - iUbc - 1), _
                             Shi, Ka, Bo)
-                kakko = ""
+                NewExp = ""
             End If
 
 
             '   文字が単独の場合
-            If kakko <> "" And (ibo1 <> 1 And ibo3 <> _
-                Len(kakko)) Then
-                ka1 = InStr(kakko, "）（")
+            If NewExp <> "" And (iMkc <> 1 And iUbc <> _
+                Len(NewExp)) Then
+                KinouKakko_mae = InStr(NewExp, "）（")
 
-                If iUmc = ka1 Then           ' "）（"の"）"と一致するかを確認    
-                    If DispCalkRoadHyoji Then Console.WriteLine("<<7>> " & kakko)
-                    ChS = Left(kakko, ka1)
+                If iUmc = KinouKakko_mae Then           ' "）（"の"）"と一致するかを確認    
+                    If DispCalkRoadHyoji Then Console.WriteLine("<<7>> " & NewExp)
+                    ChS = Left(NewExp, KinouKakko_mae)
                     If Left(ChS, 1) = "（" Then
                         ChS = Mid(ChS, 2, Len(ChS) - 2)
                     End If
                     iUmc = iUmc - 2
-                    kakko = Right(kakko, Len(kakko) - ka1)
+                    NewExp = Right(NewExp, Len(NewExp) - KinouKakko_mae)
                     Call BunsuShikiTukuri(ChS, Shi, Ka, Bo)
-                    BunsuShikiTukuri = BunsuShikiTukuri(kakko, Shi, Ka, Bo)
-                    kakko = ""
+                    BunsuShikiTukuri = BunsuShikiTukuri(NewExp, Shi, Ka, Bo)
+                    NewExp = ""
                 End If
-                If 0 < iMmc And iUmc = Len(kakko) Then
+                If 0 < iMmc And iUmc = Len(NewExp) Then
                     '   上記 "（"がない場合の処理
-                    If DispCalkRoadHyoji Then Console.WriteLine("<<8>> " & kakko)
-                    ChS = Left(kakko, iMmc)
+                    If DispCalkRoadHyoji Then Console.WriteLine("<<8>> " & NewExp)
+                    ChS = Left(NewExp, iMmc)
                     Call PartsBunsu(ChS, Shi, Ka, Bo)
-                    ChB = Right(kakko, Len(kakko) - iUmc + 1)
-                    kakko = Mid(kakko, iMmc + 1, iUmc - iMmc - 1)
-                    BunsuShikiTukuri = BunsuShikiTukuri(kakko, Shi, Ka, Bo)
+                    ChB = Right(NewExp, Len(NewExp) - iUmc + 1)
+                    NewExp = Mid(NewExp, iMmc + 1, iUmc - iMmc - 1)
+                    BunsuShikiTukuri = BunsuShikiTukuri(NewExp, Shi, Ka, Bo)
                     Call PartsBunsu(ChB, Shi, Ka, Bo)
-                    kakko = ""
+                    NewExp = ""
                 End If
-                If 1 = ibo1 And ibo3 + 1 = iMmc And iUmc + 1 = ibo2 Then
-                    If DispCalkRoadHyoji Then Console.WriteLine("<<9>> " & kakko)
-                    kakko = "［" & Mid(kakko, ibo1 + 1, ibo3 - ibo1 - 1) & _
-                        Mid(kakko, iMmc, iUmc - iMmc + 1) & "］" & _
-                        Right(kakko, Len(kakko) - iUmc)
-                    Call BunsuShikiTukuri(kakko, Shi, Ka, Bo)
-                    kakko = ""
+                If 1 = iMkc And iUbc + 1 = iMmc And iUmc + 1 = islash Then
+                    If DispCalkRoadHyoji Then Console.WriteLine("<<9>> " & NewExp)
+                    NewExp = "［" & Mid(NewExp, iMkc + 1, iUbc - iMkc - 1) & _
+                        Mid(NewExp, iMmc, iUmc - iMmc + 1) & "］" & _
+                        Right(NewExp, Len(NewExp) - iUmc)
+                    Call BunsuShikiTukuri(NewExp, Shi, Ka, Bo)
+                    NewExp = ""
                 End If
             End If
 
-            If kakko <> "" Then
+            If NewExp <> "" Then
                 Console.ForegroundColor = AttentColor
-                Console.Write(" " & StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Narrow) & " ")
+                Console.Write(" " & StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Narrow) & " ")
                 Console.ForegroundColor = ConsoleColor.Magenta
                 Console.WriteLine("：　式の設定をチェックしてください。")
             End If
@@ -2845,119 +2845,119 @@ ExitWhile:
     ''' </summary>
     Function ForIn(ByVal MainExp As String) As String
         ' 4d - 2d[x - 7y + (c + 5) / 2]への対応
-        Dim kakko, ChB As String
+        Dim NewExp, ChB As String
         Dim sang As String
         Dim ShikiKa As String
         ShikiKa = ""
-        Dim ibo1, ibo2, ibo3, ipm, iMmc, iUmc As Integer
-        Dim KouOwari, ShinkaNaiBuOwari As Integer
+        Dim iMkc, islash, iUbc, ipm, iMmc, iUmc As Integer
+        Dim s_ushi, s_mae As Integer
         Do Until MainExp = ""
 
-            Call KouIchiJohoZen(StrConv(MainExp, VbStrConv.Lowercase + VbStrConv.Wide), ShinkaNaiBuOwari, KouOwari)
+            Call KouIchiJohoZen(StrConv(MainExp, VbStrConv.Lowercase + VbStrConv.Wide), s_mae, s_ushi)
 
-            If ShinkaNaiBuOwari = 0 Then        ' 項の先頭に符号がない
-                kakko = Left(MainExp, KouOwari)
-                MainExp = Right(MainExp, Len(MainExp) - KouOwari)
+            If s_mae = 0 Then        ' 項の先頭に符号がない
+                NewExp = Left(MainExp, s_ushi)
+                MainExp = Right(MainExp, Len(MainExp) - s_ushi)
             Else                                ' 項の先頭が符号
-                kakko = Left(MainExp, ShinkaNaiBuOwari)
+                NewExp = Left(MainExp, s_mae)
                 MainExp = Right(MainExp, Len(MainExp) - 1)
             End If
 
             '   分数の有無をチェック
-            If InStr(kakko, "/", CompareMethod.Binary) = 0 Then
-                If DispCalkRoadInner Then Console.WriteLine("((1)) ax+by :" & kakko)
-                ShikiKa = ShikiKa & kakko
-                kakko = ""
+            If InStr(NewExp, "/", CompareMethod.Binary) = 0 Then
+                If DispCalkRoadInner Then Console.WriteLine("((1)) ax+by :" & NewExp)
+                ShikiKa = ShikiKa & NewExp
+                NewExp = ""
             End If
-            Call IchiJoHoZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), ibo2, ibo1, ibo3, ipm)
-            Call KawatoriZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), iMmc, iUmc)
-            If kakko <> "" And ibo2 > 0 And ipm = 0 _
+            Call IchiJoHoZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), islash, iMkc, iUbc, ipm)
+            Call KawatoriZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), iMmc, iUmc)
+            If NewExp <> "" And islash > 0 And ipm = 0 _
                 And iMmc = iUmc Then
                 If DispCalkRoadInner Then _
-                    Console.WriteLine("((2)) a/b,ax/b,[a]x/b,[ax]/b" & vbCrLf & "Exp = " & kakko)
-                kakko = TransForm(kakko, "[", "", 1)
-                kakko = TransForm(kakko, "]", "", 1)
-                sang = kakko
+                    Console.WriteLine("((2)) a/b,ax/b,[a]x/b,[ax]/b" & vbCrLf & "Exp = " & NewExp)
+                NewExp = TransForm(NewExp, "[", "", 1)
+                NewExp = TransForm(NewExp, "]", "", 1)
+                sang = NewExp
                 ' Removing the digits leaves the letters and "/": "3x/4" → "x/".
                 CheckOperatorNum(sang)
                 If sang <> "/" Then
-                    Call IchiJoHoZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), ibo2, ibo1, ibo3, ipm)
+                    Call IchiJoHoZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), islash, iMkc, iUbc, ipm)
 
-                    If Left(kakko, 1) = Left(sang, 1) Then
+                    If Left(NewExp, 1) = Left(sang, 1) Then
                         ChB = "1"
                     Else
-                        ChB = Left(kakko, ibo2 - Len(sang))
+                        ChB = Left(NewExp, islash - Len(sang))
                     End If
-                    ShikiKa = ShikiKa & ChB & Right(kakko, Len(kakko) - ibo2 + 1) & _
+                    ShikiKa = ShikiKa & ChB & Right(NewExp, Len(NewExp) - islash + 1) & _
                         "(" & Left(sang, Len(sang) - 1) & ")"
                 Else
-                    ShikiKa = ShikiKa & kakko
+                    ShikiKa = ShikiKa & NewExp
                 End If
-                kakko = ""
+                NewExp = ""
             End If
             '   分子にカッコがある場合の精査
-            If kakko <> "" And 0 < ibo1 And ibo3 + 1 = iMmc And _
-                iUmc + 1 = ibo2 Then
+            If NewExp <> "" And 0 < iMkc And iUbc + 1 = iMmc And _
+                iUmc + 1 = islash Then
                 If DispCalkRoadInner Then _
-                        Console.WriteLine("((3<-2>)) [a]( ～ )/b :" & "Exp = " & kakko)
-                kakko = Mid(kakko, ibo1 + 1, ibo3 - ibo1 - 1) & _
-                    Right(kakko, Len(kakko) - iMmc + 1)
-                Call IchiJoHoZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), ibo2, ibo1, ibo3, ipm)
-                Call KawatoriZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), iMmc, iUmc)
+                        Console.WriteLine("((3<-2>)) [a]( ～ )/b :" & "Exp = " & NewExp)
+                NewExp = Mid(NewExp, iMkc + 1, iUbc - iMkc - 1) & _
+                    Right(NewExp, Len(NewExp) - iMmc + 1)
+                Call IchiJoHoZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), islash, iMkc, iUbc, ipm)
+                Call KawatoriZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), iMmc, iUmc)
 
             End If
 
-            If kakko <> "" And ibo1 = ibo3 And 0 < iMmc And _
-                iUmc + 1 = ibo2 Then
+            If NewExp <> "" And iMkc = iUbc And 0 < iMmc And _
+                iUmc + 1 = islash Then
                 If DispCalkRoadInner Then _
-                        Console.WriteLine("((3<-1>)) a( ～ )/b :" & "Exp = " & kakko)
-                kakko = Left(kakko, iMmc - 1) & "[" & _
-                    Mid(kakko, iMmc + 1, iUmc - iMmc - 1) & "]" & _
-                    Right(kakko, Len(kakko) - iUmc)
-                Call IchiJoHoZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), ibo2, ibo1, ibo3, ipm)
-                Call KawatoriZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), iMmc, iUmc)
+                        Console.WriteLine("((3<-1>)) a( ～ )/b :" & "Exp = " & NewExp)
+                NewExp = Left(NewExp, iMmc - 1) & "[" & _
+                    Mid(NewExp, iMmc + 1, iUmc - iMmc - 1) & "]" & _
+                    Right(NewExp, Len(NewExp) - iUmc)
+                Call IchiJoHoZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), islash, iMkc, iUbc, ipm)
+                Call KawatoriZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), iMmc, iUmc)
             End If
             '       <3>    [ ～ ]/b
-            If kakko <> "" And 0 < ibo1 And ibo1 < ibo3 And _
-                ibo3 + 1 = ibo2 And _
-                (iMmc = iUmc Or ibo1 < iMmc) Then
+            If NewExp <> "" And 0 < iMkc And iMkc < iUbc And _
+                iUbc + 1 = islash And _
+                (iMmc = iUmc Or iMkc < iMmc) Then
                 If DispCalkRoadInner Then Console.WriteLine( _
-                    "((3<0>)) [ ～ ]/b :" & "Exp = " & kakko)
+                    "((3<0>)) [ ～ ]/b :" & "Exp = " & NewExp)
                 '       [a]( ～ )/bの解消
-                If ibo1 > 1 Then
-                    kakko = "[" & Left(kakko, ibo1 - 1) & "(" & _
-                        ForIn(Mid(kakko, ibo1 + 1, ibo3 - ibo1 - 1)) & ")]" & _
-                        Right(kakko, Len(kakko) - ibo3)
-                    Call IchiJoHoZen(StrConv(kakko, VbStrConv.Lowercase + VbStrConv.Wide), ibo2, ibo1, ibo3, ipm)
+                If iMkc > 1 Then
+                    NewExp = "[" & Left(NewExp, iMkc - 1) & "(" & _
+                        ForIn(Mid(NewExp, iMkc + 1, iUbc - iMkc - 1)) & ")]" & _
+                        Right(NewExp, Len(NewExp) - iUbc)
+                    Call IchiJoHoZen(StrConv(NewExp, VbStrConv.Lowercase + VbStrConv.Wide), islash, iMkc, iUbc, ipm)
                 End If
-                ShikiKa = ShikiKa & "1" & Right(kakko, Len(kakko) - ibo2 + 1) & _
-                        "(" & ForIn(Mid(kakko, ibo1 + 1, ibo3 - ibo1 - 1)) & ")"
-                kakko = ""
+                ShikiKa = ShikiKa & "1" & Right(NewExp, Len(NewExp) - islash + 1) & _
+                        "(" & ForIn(Mid(NewExp, iMkc + 1, iUbc - iMkc - 1)) & ")"
+                NewExp = ""
 
             End If
             '    分子が単独の場合
-            If kakko <> "" And 0 < iMmc And iUmc = Len(kakko) Then
+            If NewExp <> "" And 0 < iMmc And iUmc = Len(NewExp) Then
                 If DispCalkRoadInner Then _
-                    Console.WriteLine("((4)) a( ～ ) :" & vbCrLf & "Exp = " & kakko)
-                ShikiKa = ShikiKa & Left(kakko, iMmc)
-                ShikiKa = ShikiKa & ForIn(Mid(kakko, iMmc + 1, iUmc - iMmc - 1))
+                    Console.WriteLine("((4)) a( ～ ) :" & vbCrLf & "Exp = " & NewExp)
+                ShikiKa = ShikiKa & Left(NewExp, iMmc)
+                ShikiKa = ShikiKa & ForIn(Mid(NewExp, iMmc + 1, iUmc - iMmc - 1))
                 ShikiKa = ShikiKa & ")"
-                kakko = ""
+                NewExp = ""
             End If
 
             '    分数　(a/b)( ～ )のとき
-            If kakko <> "" And iMmc = 1 And _
-                    Mid(kakko, iUmc + 1, 1) = "(" Then
+            If NewExp <> "" And iMmc = 1 And _
+                    Mid(NewExp, iUmc + 1, 1) = "(" Then
                 If DispCalkRoadInner Then _
-                    Console.WriteLine("((6)) (a/b)( ～ ) :" & vbCrLf & "Exp = " & kakko)
-                ShikiKa = ShikiKa & ForIn(Mid(kakko, 2, iUmc - 2))
-                ShikiKa = ShikiKa & "(" & ForIn(Mid(kakko, iUmc + 2, Len(kakko) - iUmc - 2))
+                    Console.WriteLine("((6)) (a/b)( ～ ) :" & vbCrLf & "Exp = " & NewExp)
+                ShikiKa = ShikiKa & ForIn(Mid(NewExp, 2, iUmc - 2))
+                ShikiKa = ShikiKa & "(" & ForIn(Mid(NewExp, iUmc + 2, Len(NewExp) - iUmc - 2))
                 ShikiKa = ShikiKa & ")"
-                kakko = ""
+                NewExp = ""
             End If
-            If kakko <> "" And DispCalkRoadInner Then
-                Console.WriteLine("内部式 未処理 : " & kakko & " :")
-                kakko = ""
+            If NewExp <> "" And DispCalkRoadInner Then
+                Console.WriteLine("内部式 未処理 : " & NewExp & " :")
+                NewExp = ""
             End If
         Loop
         Return ShikiKa
