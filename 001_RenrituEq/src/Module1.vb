@@ -290,7 +290,7 @@ Module Module1
               Command As String, ByVal ShikiNoFront As Integer, ByRef _
               Comm As String) As Boolean
 
-        Dim Left3 As String
+        Dim Left1 As String
         Dim PLeftExp, PRightExp, LeftExp, RightExp As String
         Dim PShikiNo As Integer
         Dim CompKekka As Boolean = False
@@ -298,8 +298,8 @@ Module Module1
 
         '   解答の前処理
         Console.ForegroundColor = AttentColor
-        Left3 = Left(Comm, 1)
-        Select Case Left3
+        Left1 = Left(Comm, 1)
+        Select Case Left1
 
                 '   移項処理
             Case "+", "-"
@@ -1000,7 +1000,7 @@ Module Module1
     ''' </summary>
     Function InnerCommandTest(ByVal Command As String, ByVal ShikiNoFront As Integer, _
             ByVal Comm As String, ByVal i As Integer) As Boolean
-        Dim Left3 As String
+        Dim Left1 As String
         InnerCommandTest = True
         If Command = "不定です。" Then
             Command = "T"
@@ -1051,8 +1051,8 @@ Module Module1
                     Console.WriteLine(" 式番号に異常があります。")
                     InnerCommandTest = False
                 Case Else
-                    Left3 = Left(Comm, 1)
-                    Select Case Left3
+                    Left1 = Left(Comm, 1)
+                    Select Case Left1
                         Case "+", "-", "*", "/", "M", "I"
                             ' CheckOperator returns True when characters other than digits, a-z
                             ' and + - * / ( ) [ ] remain. "I[n]" is checked separately below.
@@ -1095,19 +1095,19 @@ Module Module1
                                 Console.WriteLine(" 分母が 0 は計算できません。")
                                 InnerCommandTest = False
                                 GoTo TestEnd
-                            ElseIf (Left3 = "*" Or Left3 = "+" Or Left3 = "-") And _
+                            ElseIf (Left1 = "*" Or Left1 = "+" Or Left1 = "-") And _
                                 InStr(3, Comm, "/-") > 0 Then
                                 ' For example "*3/-4"; the minus belongs in the numerator.
                                 Console.ForegroundColor = AttentColor
                                 Console.WriteLine(" 分母に負の数は使えません。分子に付けてください。")
                                 InnerCommandTest = False
                                 GoTo TestEnd
-                            ElseIf Left3 = "*" And InStr(1, Comm, "*/") > 0 Then
+                            ElseIf Left1 = "*" And InStr(1, Comm, "*/") > 0 Then
                                 Console.ForegroundColor = ErrorColor
                                 Console.WriteLine(" 掛け算する数が、見つかりません。")
                                 InnerCommandTest = False
                                 GoTo TestEnd
-                            ElseIf Left3 = "*" Or Left3 = "/" Then
+                            ElseIf Left1 = "*" Or Left1 = "/" Then
                                 Dim str1, str2 As String
                                 str2 = InStr(3, Comm, "+")
                                 str1 = InStr(3, Comm, "-")
