@@ -1419,43 +1419,43 @@ ExitDO:
     Function Bunpai(ByVal ss As String) As String
         '        ( ～ )の分配法則による計算の実行
         'ss の冒頭は ( ～ )とする。
-        Dim MagariKigoA, WaruKigoA, FirstKigoA, FirstKigoB As String
-        Dim MagariKigoA2, WaruKigoA2, FirstKigoA2, FirstKigoB2 As String
-        Dim Kurai As String
-        Dim MasaA, kugiA, MaXBox As Integer
-        MagariKigoA = "" : WaruKigoA = ""
-        FirstKigoA = "" : FirstKigoB = ""
-        MagariKigoA2 = "" : WaruKigoA2 = ""
-        FirstKigoA2 = "" : FirstKigoB2 = ""
+        Dim SN1, SC1, BN1, BC1 As String
+        Dim SN2, SC2, BN2, BC2 As String
+        Dim Kekka As String
+        Dim mae, ushiro, Len_Gen As Integer
+        SN1 = "" : SC1 = ""
+        BN1 = "" : BC1 = ""
+        SN2 = "" : SC2 = ""
+        BN2 = "" : BC2 = ""
 
         If Right(ss, 1) = ")" Then
             ss = Left(ss, Len(ss) - 1) & "+"
         End If
-        Kurai = ""
-        MaXBox = Len(ss)
-        MasaA = InStr(1, ss, "(")
-        Call Bunkatsu(Left(ss, MasaA - 1), _
-            MagariKigoA, WaruKigoA, FirstKigoA, FirstKigoB)
+        Kekka = ""
+        Len_Gen = Len(ss)
+        mae = InStr(1, ss, "(")
+        Call Bunkatsu(Left(ss, mae - 1), _
+            SN1, SC1, BN1, BC1)
         ' Drops the coefficient's leading "+", leaving the signed number: "+-2" → "-2".
-        MagariKigoA = Right(MagariKigoA, Len(MagariKigoA) - 1)
+        SN1 = Right(SN1, Len(SN1) - 1)
         ' Skips past "(+" so the first term starts at its coefficient.
-        MasaA = MasaA + 2
+        mae = mae + 2
         Do
-            kugiA = InStr(MasaA, ss, "+")
-            If kugiA = 0 Then Exit Do
-            Bunkatsu(Mid(ss, MasaA, kugiA - MasaA), _
-                    MagariKigoA2, WaruKigoA2, FirstKigoA2, FirstKigoB2)
-            Call KeisuWarizan(MagariKigoA, FirstKigoA, MagariKigoA2,
-                 FirstKigoA2, MagariKigoA2, FirstKigoA2)
-            Call HensuWarizan(WaruKigoA, FirstKigoB, WaruKigoA2,
-                 FirstKigoB2, WaruKigoA2, FirstKigoB2)
-            Kurai = Kurai & "+" & MagariKigoA2 & WaruKigoA2 & "/" &
-                FirstKigoA2 & FirstKigoB2
-            MasaA = kugiA + 1
+            ushiro = InStr(mae, ss, "+")
+            If ushiro = 0 Then Exit Do
+            Bunkatsu(Mid(ss, mae, ushiro - mae), _
+                    SN2, SC2, BN2, BC2)
+            Call KeisuWarizan(SN1, BN1, SN2,
+                 BN2, SN2, BN2)
+            Call HensuWarizan(SC1, BC1, SC2,
+                 BC2, SC2, BC2)
+            Kekka = Kekka & "+" & SN2 & SC2 & "/" &
+                BN2 & BC2
+            mae = ushiro + 1
         Loop
         ' Str gives non-negative numbers a leading space; those spaces are removed here.
-        Kurai = TransForm(Kurai, " ", "", 1)
-        Bunpai = Kurai
+        Kekka = TransForm(Kekka, " ", "", 1)
+        Bunpai = Kekka
     End Function
     ''' <summary>
     ''' Multiplies MN/MBN by SN/SBN, reduces by the common divisor and keeps the sign on the
@@ -1464,23 +1464,23 @@ ExitDO:
     ''' </summary>
     Sub KeisuWarizan(ByVal MN As String, ByVal MBN As String, ByVal SN As String,
             ByVal SBN As String, ByRef s As String, ByRef B As String)
-        Dim omin, kmin As Integer
-        Dim temint As Long
+        Dim Bunbo, Bunshi As Integer
+        Dim Kouyaku As Long
         Try
-            kmin = CInt(Val(MN) * Val(SN))
-            omin = CInt(Val(MBN) * Val(SBN))
+            Bunshi = CInt(Val(MN) * Val(SN))
+            Bunbo = CInt(Val(MBN) * Val(SBN))
         Catch
             MsgBox("数が大きすぎます。" & vbCrLf & "終了します。", MsgBoxStyle.OkOnly, "エラー報告")
             End
         End Try
-        temint = GCM(Math.Abs(kmin), Math.Abs(omin))
-        If omin < 0 Then
-            kmin = CInt((-1 * kmin) / temint)
+        Kouyaku = GCM(Math.Abs(Bunshi), Math.Abs(Bunbo))
+        If Bunbo < 0 Then
+            Bunshi = CInt((-1 * Bunshi) / Kouyaku)
         Else
-            kmin = CInt(kmin / temint)
+            Bunshi = CInt(Bunshi / Kouyaku)
         End If
-        omin = CInt(Math.Abs(omin / temint))
-        s = Str(kmin) : B = Str(omin)
+        Bunbo = CInt(Math.Abs(Bunbo / Kouyaku))
+        s = Str(Bunshi) : B = Str(Bunbo)
     End Sub
     ''' <summary>
     ''' Euclid by repeated subtraction: (12, 8) → (8, 4) → (4, 4) → 4. It returns 1 when either
@@ -1537,21 +1537,21 @@ ExitDO:
     Sub Bunkatsu(ByVal ss As String, ByRef SN As String,
                   ByRef SC As String, ByRef BN As String, ByRef BC As String)
         '        文字部分と数学部分の分離（内部表現 : ax/b）
-        Dim smusibu As Integer
-        Dim MaXbox As Integer
-        MaXbox = Len(ss)
-        smusibu = MaXbox
+        Dim Idx As Integer
+        Dim Lng As Integer
+        Lng = Len(ss)
+        Idx = Lng
         Do
-            smusibu = smusibu - 1
-            If Mid(ss, smusibu, 1) = "/" Then
-                Call KeisuHensu(Right(ss, MaXbox - smusibu), BN, BC)
+            Idx = Idx - 1
+            If Mid(ss, Idx, 1) = "/" Then
+                Call KeisuHensu(Right(ss, Lng - Idx), BN, BC)
                 Exit Do
             End If
-        Loop Until smusibu = 1
-        If smusibu = 1 Then
+        Loop Until Idx = 1
+        If Idx = 1 Then
             BN = "+1" : BC = ""
         Else
-            ss = Left(ss, smusibu - 1)
+            ss = Left(ss, Idx - 1)
         End If
 
         Call KeisuHensu(ss, SN, SC)

@@ -243,36 +243,36 @@ Module Module1
     End Function
     Sub KeisuTsukuri(Exp As String, ByRef A As Integer, ByRef ACh As String, ByRef B As Integer, ByRef BCh As String, ByRef C As Integer, ByRef CCh As String)
 
-        Dim mae, ushiro, Bo1, Saiko, Bo2, Keiko, Bo3, Tm As Integer
+        Dim mae, ushiro, Bo1, Shi1, Bo2, Shi2, Bo3, Shi3 As Integer
         Dim Gmem, BS As String
 
         Gmem = ""
         KouIchiJohoZen(StrConv(Exp, VbStrConv.Wide Or VbStrConv.Lowercase), mae, ushiro)
         BS = Left(Exp, ushiro)
         Exp = Right(Exp, Len(Exp) - ushiro)
-        BunsuBunkai(BS, ACh, Saiko, Bo1, Gmem)
-        If Gmem = "-" Then Saiko = -1 * Saiko
+        BunsuBunkai(BS, ACh, Shi1, Bo1, Gmem)
+        If Gmem = "-" Then Shi1 = -1 * Shi1
         KouIchiJohoZen(StrConv(Exp, VbStrConv.Wide Or VbStrConv.Lowercase), mae, ushiro)
         BS = Left(Exp, ushiro)
         Exp = Right(Exp, Len(Exp) - ushiro)
-        BunsuBunkai(BS, BCh, Keiko, Bo2, Gmem)
-        If Gmem = "-" Then Keiko = -1 * Keiko
+        BunsuBunkai(BS, BCh, Shi2, Bo2, Gmem)
+        If Gmem = "-" Then Shi2 = -1 * Shi2
         KouIchiJohoZen(StrConv(Exp, VbStrConv.Wide Or VbStrConv.Lowercase), mae, ushiro)
         BS = Left(Exp, ushiro)
         Exp = Right(Exp, Len(Exp) - ushiro)
-        BunsuBunkai(BS, CCh, Tm, Bo3, Gmem)
-        If Gmem = "-" Then Tm = -1 * Tm
+        BunsuBunkai(BS, CCh, Shi3, Bo3, Gmem)
+        If Gmem = "-" Then Shi3 = -1 * Shi3
         ' Cross-multiplies the three fractions onto a common denominator. Example: x/2+y/3-1 gives
-        ' Saiko 1·3·1=3, Keiko 2·1·1=2 and Tm 2·3·(-1)=-6. GCM 1 then leaves 3x+2y-6.
-        Saiko = Saiko * Bo2 * Bo3
-        Keiko = Bo1 * Keiko * Bo3
-        Tm = Bo1 * Bo2 * Tm
+        ' Shi1 1·3·1=3, Shi2 2·1·1=2 and Shi3 2·3·(-1)=-6. GCM 1 then leaves 3x+2y-6.
+        Shi1 = Shi1 * Bo2 * Bo3
+        Shi2 = Bo1 * Shi2 * Bo3
+        Shi3 = Bo1 * Bo2 * Shi3
         ' GCM returns 1 when a value is zero, so the three are reduced only when all are nonzero:
         ' 2x+4y with no constant stays 2, 4, 0.
-        Dim ckou As Integer = GCM(Saiko, GCM(Keiko, Tm))
-        A = Saiko / ckou
-        B = Keiko / ckou
-        C = Tm / ckou
+        Dim ckou As Integer = GCM(Shi1, GCM(Shi2, Shi3))
+        A = Shi1 / ckou
+        B = Shi2 / ckou
+        C = Shi3 / ckou
     End Sub
     Function MondaiHanteiRen(StringLine As String) As Boolean
 
@@ -1115,7 +1115,7 @@ dbend:  Return ss
         Dim mae, ushiro, Len_Gen As Integer
         Dim SN1, SC1, BN1, BC1 As String
         Dim SN2, SC2, BN2, BC2 As String
-        Dim Gkaza As String
+        Dim Kekka As String
 
         SN1 = "" : SC1 = "" : BN1 = "" : BC1 = ""
         SN2 = "" : SC2 = "" : BN2 = "" : BC2 = ""
@@ -1123,7 +1123,7 @@ dbend:  Return ss
         ' Turning the closing ")" into "+" lets every inner term, including the last, end at a
         ' "+".
         If Right(ss, 1) = ")" Then ss = Left(ss, Len(ss) - 1) & "+"
-        Gkaza = ""
+        Kekka = ""
         Len_Gen = Len(ss)
         mae = InStr(1, ss, "(") ' mae は (　)
         Bunkatsu(Left(ss, mae - 1), SN1, SC1, BN1, BC1)
@@ -1137,38 +1137,38 @@ dbend:  Return ss
             Bunkatsu(Mid(ss, mae, ushiro - mae), SN2, SC2, BN2, BC2)
             KeisuWarizan(SN1, BN1, SN2, BN2, SN2, BN2)
             HensuWarizan(SC1, BC1, SC2, BC2, SC2, BC2)
-            Gkaza = Gkaza & "+" & SN2 & SC2 & "/" & BN2 & BC2
+            Kekka = Kekka & "+" & SN2 & SC2 & "/" & BN2 & BC2
             mae = ushiro + 1
         Loop
-        Bunpai = TransForm(Gkaza, " ", "", 1)
+        Bunpai = TransForm(Kekka, " ", "", 1)
 
     End Function
     Sub KeisuWarizan(MN As String, MBN As String, SN As String, SBN As String, ByRef s As String, ByRef B As String)
 
-        Dim BY, SLong As Integer
-        Dim larg As Long
+        Dim Bunbo, Bunshi As Integer
+        Dim Kouyaku As Long
         Try
             ' Val returns Double, so the product itself cannot overflow. The assignment into
             ' Integer throws once the value leaves the Integer range, and the Catch turns that
             ' into a message and exit.
-            SLong = Val(MN) * Val(SN)
-            BY = Val(MBN) * Val(SBN)
+            Bunshi = Val(MN) * Val(SN)
+            Bunbo = Val(MBN) * Val(SBN)
         Catch
             MsgBox("数が大きすぎます。" & vbCrLf & "終了します。", , "エラー報告")
             End
         End Try
-        larg = GCM(Math.Abs(SLong), Math.Abs(BY))
+        Kouyaku = GCM(Math.Abs(Bunshi), Math.Abs(Bunbo))
         ' The sign moves to the numerator and the denominator stays positive. Example: 2/3 times
         ' -3/4 gives -6/12, reduced to -1/2. Str puts a leading space before nonnegative numbers,
         ' and callers strip it.
-        If BY < 0 Then
-            SLong = (-1 * SLong) / larg
+        If Bunbo < 0 Then
+            Bunshi = (-1 * Bunshi) / Kouyaku
         Else
-            SLong = (SLong) / larg
+            Bunshi = (Bunshi) / Kouyaku
         End If
-        BY = Math.Abs(BY / larg)
-        s = Str(SLong)
-        B = Str(BY)
+        Bunbo = Math.Abs(Bunbo / Kouyaku)
+        s = Str(Bunshi)
+        B = Str(Bunbo)
 
     End Sub
     ''' <summary>
