@@ -545,41 +545,41 @@ Module Module1
     Sub ShikinoKaGen(ByRef i As Integer, ByVal ShikiNoFront As Integer, ByVal Comm As String)
         '        式の間への挿入　式の書き下し処理
         Dim p, j, k, kMae As Integer
-        Dim PalLE, InLE, pShikiLEF, MemShikiLEF, MemLERf1, MemShikiLERf2, _
-        PalRE, InRE, MemShikiREF1, MemShikiREF2, pShikiREF1, pShikiREFf2, KugiriLine As String
+        Dim PLE, InLE, PLE1, PLE2, InLE1, InLE2, _
+        PRE, InRE, InRE1, InRE2, PRE1, PRE2, KugiriLine As String
 
         p = InStr(Comm, "[")
         j = Val(Mid(Comm, p + 1, InStr(Comm, "]") - p - 1))
         k = 0
 
-        MemLERf1 = MemLeftExp(ShikiNoFront, 2)
-        MemShikiLERf2 = MemLeftExp(j, 2)
+        InLE1 = MemLeftExp(ShikiNoFront, 2)
+        InLE2 = MemLeftExp(j, 2)
         ' Each side keeps both operands in parentheses: "(2x+y)+(x-y)".
-        InLE = "(" & MemLERf1 & ")" & Left(Comm, 1) & "(" & MemShikiLERf2 & ")"
-        pShikiLEF = MemLeftExp(ShikiNoFront, 1)
-        MemShikiLEF = MemLeftExp(j, 1)
-        PalLE = "(" & pShikiLEF & ")" & Left(Comm, 1) & "(" & MemShikiLEF & ")"
+        InLE = "(" & InLE1 & ")" & Left(Comm, 1) & "(" & InLE2 & ")"
+        PLE1 = MemLeftExp(ShikiNoFront, 1)
+        PLE2 = MemLeftExp(j, 1)
+        PLE = "(" & PLE1 & ")" & Left(Comm, 1) & "(" & PLE2 & ")"
 
-        MemShikiREF1 = MemRightExp(ShikiNoFront, 2)
-        MemShikiREF2 = MemRightExp(j, 2)
-        InRE = "(" & MemShikiREF1 & ")" &
-            Left(Comm, 1) & "(" & MemShikiREF2 & ")"
-        pShikiREF1 = MemRightExp(ShikiNoFront, 1)
-        pShikiREFf2 = MemRightExp(j, 1)
-        PalRE = "(" & pShikiREF1 & ")" &
-            Left(Comm, 1) & "(" & pShikiREFf2 & ")"
+        InRE1 = MemRightExp(ShikiNoFront, 2)
+        InRE2 = MemRightExp(j, 2)
+        InRE = "(" & InRE1 & ")" &
+            Left(Comm, 1) & "(" & InRE2 & ")"
+        PRE1 = MemRightExp(ShikiNoFront, 1)
+        PRE2 = MemRightExp(j, 1)
+        PRE = "(" & PRE1 & ")" &
+            Left(Comm, 1) & "(" & PRE2 & ")"
 
         '    式の記憶
-        Call HozonExp(i, PalLE, PalRE,
+        Call HozonExp(i, PLE, PRE,
                          InLE, InRE)
         k = 0
-        Call ShikinoKagenHyoji("　", pShikiLEF,
-                            pShikiREF1, k)
+        Call ShikinoKagenHyoji("　", PLE1,
+                            PRE1, k)
         ' The rule under the sum must be as wide as the wider of the two operand lines.
         kMae = k
         ' The operator is printed full width so it lines up with the full-width rows.
         Call ShikinoKagenHyoji(StrConv(Left(Comm, 1), VbStrConv.Lowercase + VbStrConv.Wide),
-                MemShikiLEF, pShikiREFf2, k)
+                PLE2, PRE2, k)
         If (k < kMae) Then
             k = kMae
         End If
@@ -609,18 +609,18 @@ Module Module1
     ''' row.
     ''' </summary>
     Function ShikinoKagenHyoji(ByVal Enzan As String, ByVal LeftExp As String, ByVal RightExp As String, ByRef L As Integer) As Integer
-        Dim P As Boolean
-        Dim PalLE, PkaLE, PRightExp, PboLE, PkaRE, PboRE As String
-        PalLE = "" : PkaLE = "" : PboLE = ""
-        PRightExp = "" : PkaRE = "" : PboRE = ""
+        Dim LeftSlash As Boolean
+        Dim PshiLE, PkaLE, PshiRE, PboLE, PkaRE, PboRE As String
+        PshiLE = "" : PkaLE = "" : PboLE = ""
+        PshiRE = "" : PkaRE = "" : PboRE = ""
 
-        P = JointHenS(LeftExp, PalLE, PkaLE, PboLE)
-        Dim PP As Boolean = JointHenS(RightExp, PRightExp, PkaRE, PboRE)
+        LeftSlash = JointHenS(LeftExp, PshiLE, PkaLE, PboLE)
+        Dim RightSlash As Boolean = JointHenS(RightExp, PshiRE, PkaRE, PboRE)
 
         Console.ForegroundColor = MojiColor
-        If (P Or PP) Then
-            PalLE = "　　" & PalLE & "   " & PRightExp
-            Console.WriteLine(PalLE)
+        If (LeftSlash Or RightSlash) Then
+            PshiLE = "　　" & PshiLE & "   " & PshiRE
+            Console.WriteLine(PshiLE)
             PkaLE = "　　" & PkaLE & " = " & PkaRE
             Console.WriteLine(PkaLE)
             If L = 0 Then
@@ -778,52 +778,52 @@ Module Module1
     ''' "...=(a,b)".
     ''' </summary>
     Sub KaiHyoji(ByVal Exp As String)
-        Dim RegShashin, Left1 As String
+        Dim Atai1, Left1 As String
         Dim i, j, k, iSlash As Integer
-        Dim Left2(4) As String
+        Dim Gyou(4) As String
 
-        ' Left2(3) is the numerator row, Left2(2) the main row and Left2(1) the denominator row,
+        ' Gyou(3) is the numerator row, Gyou(2) the main row and Gyou(1) the denominator row,
         ' matching PartsBunsu's Shi, Ka and Bo.
         Exp = StrConv(Exp, VbStrConv.Lowercase + VbStrConv.Wide)
         i = InStr(Exp, "＝")
-        PartsBunsu(Left(Exp, i), Left2(3), Left2(2), Left2(1))
+        PartsBunsu(Left(Exp, i), Gyou(3), Gyou(2), Gyou(1))
         Exp = Right(Exp, Len(Exp) - i)
         j = InStr(Exp, "，")
-        RegShashin = Mid(Exp, 2, j - 2)
+        Atai1 = Mid(Exp, 2, j - 2)
         Exp = Mid(Exp, j + 1, Len(Exp) - j - 1)
-        PartsBunsu("（　", Left2(3), Left2(2), Left2(1))
-        Left1 = Left(RegShashin, 1)
+        PartsBunsu("（　", Gyou(3), Gyou(2), Gyou(1))
+        Left1 = Left(Atai1, 1)
         If Left1 = "－" Or Left1 = "＋" Then
-            PartsBunsu(Left1, Left2(3), Left2(2), Left2(1))
-            RegShashin = Right(RegShashin, Len(RegShashin) - 1)
+            PartsBunsu(Left1, Gyou(3), Gyou(2), Gyou(1))
+            Atai1 = Right(Atai1, Len(Atai1) - 1)
         End If
-        iSlash = InStr(RegShashin, "／")
+        iSlash = InStr(Atai1, "／")
         If iSlash > 0 Then
-            PartsBunsu(Left(RegShashin, iSlash - 1), Right(RegShashin, Len(RegShashin) - iSlash),
-                Left2(3), Left2(2), Left2(1))
+            PartsBunsu(Left(Atai1, iSlash - 1), Right(Atai1, Len(Atai1) - iSlash),
+                Gyou(3), Gyou(2), Gyou(1))
         Else
-            PartsBunsu(RegShashin, Left2(3), Left2(2), Left2(1))
+            PartsBunsu(Atai1, Gyou(3), Gyou(2), Gyou(1))
         End If
-        PartsBunsu("　，", Left2(3), Left2(2), Left2(1))
+        PartsBunsu("　，", Gyou(3), Gyou(2), Gyou(1))
         Left1 = Left(Exp, 1)
         If Left1 = "－" Or Left1 = "＋" Then
-            PartsBunsu(Left1, Left2(3), Left2(2), Left2(1))
+            PartsBunsu(Left1, Gyou(3), Gyou(2), Gyou(1))
             Exp = Right(Exp, Len(Exp) - 1)
         End If
         k = InStr(Exp, "／")
         If k > 0 Then
             PartsBunsu(Left(Exp, k - 1), Right(Exp, Len(Exp) - k),
-                Left2(3), Left2(2), Left2(1))
+                Gyou(3), Gyou(2), Gyou(1))
         Else
-            PartsBunsu(Exp, Left2(3), Left2(2), Left2(1))
+            PartsBunsu(Exp, Gyou(3), Gyou(2), Gyou(1))
         End If
-        PartsBunsu("　）", Left2(3), Left2(2), Left2(1))
+        PartsBunsu("　）", Gyou(3), Gyou(2), Gyou(1))
         If (iSlash + k) > 0 Then
-            Console.WriteLine(Left2(3))
-            Console.WriteLine(Left2(2))
-            Console.WriteLine(Left2(1))
+            Console.WriteLine(Gyou(3))
+            Console.WriteLine(Gyou(2))
+            Console.WriteLine(Gyou(1))
         Else
-            Console.WriteLine(vbCrLf & Left2(2))
+            Console.WriteLine(vbCrLf & Gyou(2))
         End If
     End Sub
     Sub SeikaiHyoji(ByVal PN As Integer, ByVal AC As Integer)
@@ -911,7 +911,7 @@ Module Module1
     ''' </summary>
     Function SpecialOrder(ByRef Command As String, ByRef MaxShikiNo As Integer) As Boolean
         Dim i As Integer
-        Dim Masuhi, kotae As String
+        Dim LeftExp, RightExp As String
         Dim p As Process
         SpecialOrder = True
         Select Case Command
@@ -931,9 +931,9 @@ Module Module1
                 If MaxShikiNo > 0 Then
                     Console.ForegroundColor = MojiColor
                     For i = 1 To MaxShikiNo - 1
-                        Masuhi = TransExpforDisp(MemLeftExp(i, 1))
-                        kotae = TransExpforDisp(MemRightExp(i, 1))
-                        Console.Write("[ " & i & " ]  " & Masuhi & " = " & kotae)
+                        LeftExp = TransExpforDisp(MemLeftExp(i, 1))
+                        RightExp = TransExpforDisp(MemRightExp(i, 1))
+                        Console.Write("[ " & i & " ]  " & LeftExp & " = " & RightExp)
                         ' The instruction column starts at column ProbKazu, which is 50.
                         Console.SetCursorPosition(ProbKazu, Console.CursorTop)
                         Console.WriteLine(": " & MemCommand(i))
