@@ -1709,8 +1709,8 @@ ExitDO:
                 Call KakkoRule2(RightExp, "÷", Shousuu)
 
             Case "M"
-                Shousuu = CStr(IKOU(LeftExp, RightExp,
-                    Right(Comm, Len(Comm) - 1)))
+                Shousuu = IKOU(LeftExp, RightExp,
+                    Right(Comm, Len(Comm) - 1))
 
             Case "I"
             Case "S"
@@ -1790,8 +1790,8 @@ ExitDO:
                 RightExp = Shousuu & "(" & RightExp & ")"
 
             Case "M"
-                Shousuu = CStr(IKOU(LeftExp, RightExp,
-                    Right(Comm, Len(Comm) - 1)))
+                Shousuu = IKOU(LeftExp, RightExp,
+                    Right(Comm, Len(Comm) - 1))
 
             Case "I"
             Case "S"

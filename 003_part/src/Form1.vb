@@ -7,13 +7,13 @@ Public Class Form1
 
     Private Sub ListBox1_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles ListBox1.SelectedIndexChanged
         If ListBox1.SelectedItem <> Nothing Then
-            fName = CType(ListBox1.SelectedItem, String)
+            fName = ListBox1.SelectedItem
         End If
     End Sub
 
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
-        Me.Top = CType(DB1Top, Integer)
-        Me.Left = CType(DB1Left, Integer)
+        Me.Top = DB1Top
+        Me.Left = DB1Left
         ListBox1.Items.Clear()
         ' Set at load so that closing the window without opening a file ends the program.
         ResultJudge = "X"
