@@ -387,7 +387,7 @@ Module Module1
     Function HensuCheck(Mem As String, Ch As String, Syusu As Integer) As Boolean
 
         Dim Hcouter(26) As Integer
-        Dim [Char] As String = "abcdefghijklmnopqrstuvwxyz"
+        Dim Alphabet As String = "abcdefghijklmnopqrstuvwxyz"
         Dim Ji As String
         Dim i, cou As Integer
 
@@ -431,7 +431,7 @@ Module Module1
             cou = cou + Hcouter(i)
             If Hcouter(i) > 0 Then
                 If Len(Ji) > 0 Then Ji = Ji & "  "
-                Ji = Ji & Mid([Char], i, 1)
+                Ji = Ji & Mid(Alphabet, i, 1)
             End If
         Next
         ' Example: "2x+3y" counts 2, accepted with Syusu 2 but rejected with 1.
@@ -908,33 +908,33 @@ Module Module1
     Function TransFormDouble(ss As String, Moto As String, Kae As String, si As Integer) As String
         '   ss の中の Moto が Kae に 変換する。
 
-        Dim Lk, i As Integer
+        Dim ImotoLen, ikaeLen As Integer
 
-        Lk = Len(Moto)
-        i = Len(Kae)
+        ImotoLen = Len(Moto)
+        ikaeLen = Len(Kae)
         Do
-            Dim n As Integer = InStr(si, ss, Moto)
-            If n = 0 Then Exit Do
-            ss = Left(ss, n - 1) & Kae & Right(ss, Len(ss) - Lk - n + 1)
+            Dim i As Integer = InStr(si, ss, Moto)
+            If i = 0 Then Exit Do
+            ss = Left(ss, i - 1) & Kae & Right(ss, Len(ss) - ImotoLen - i + 1)
             ' Unlike TransForm, the scan restarts at the inserted text, so runs collapse fully:
             ' "+++" with "++" to "+" ends as "+".
-            si = n - 1 + i
+            si = i - 1 + ikaeLen
         Loop While Len(ss) >= si
         TransFormDouble = ss
 
     End Function
     Function TransFormNum(ss As String) As String
 
-        Dim LKR As Integer
-        Dim ChkStrings As String
+        Dim i As Integer
+        Dim Moji As String
 
-        LKR = InStr(1, ss, "(")
-        Do Until LKR = 0
-            ChkStrings = Mid(ss, LKR + 1, 1)
-            If ChkStrings <> "+" Then
-                ss = Left(ss, LKR) & "+" & Right(ss, Len(ss) - LKR)
+        i = InStr(1, ss, "(")
+        Do Until i = 0
+            Moji = Mid(ss, i + 1, 1)
+            If Moji <> "+" Then
+                ss = Left(ss, i) & "+" & Right(ss, Len(ss) - i)
             End If
-            LKR = InStr(LKR + 1, ss, "(")
+            i = InStr(i + 1, ss, "(")
         Loop
         TransFormNum = ss
 
@@ -962,25 +962,25 @@ Module Module1
     End Function
     Function TransDenomi(ss As String) As String
 
-        Dim shiko, Stri_Fhaf As String
+        Dim Moji, Kou As String
         Dim Lk_Gen, Lk As Integer
 
-        shiko = ""
+        Moji = ""
         Lk_Gen = Len(ss)  ' 文字列の長さ
         Do
             Lk = Lk_Gen - 1
             Do
-                shiko = Mid(ss, Lk, 1)  '  文字列の中から ＋ の検索
-                If shiko = "+" Then
+                Moji = Mid(ss, Lk, 1)  '  文字列の中から ＋ の検索
+                If Moji = "+" Then
                     Exit Do
-                ElseIf shiko = ")" And Mid(ss, Lk + 1, 1) = "/" Then
+                ElseIf Moji = ")" And Mid(ss, Lk + 1, 1) = "/" Then
                     Lk_Gen = Lk  ' 分母は 定まった。
                 End If
                 Lk = Lk - 1
             Loop Until Lk <= 1
-            Stri_Fhaf = Mid(ss, Lk, Lk_Gen - Lk + 1)
-            If Stri_Fhaf = "" Then Exit Do
-            ss = Left(ss, Lk - 1) & InForm_Ko(Stri_Fhaf) & Right(ss, Len(ss) - Lk_Gen)
+            Kou = Mid(ss, Lk, Lk_Gen - Lk + 1)
+            If Kou = "" Then Exit Do
+            ss = Left(ss, Lk - 1) & InForm_Ko(Kou) & Right(ss, Len(ss) - Lk_Gen)
             Lk_Gen = Lk - 1
         Loop While Lk_Gen >= 1
         TransDenomi = ss
@@ -1100,12 +1100,12 @@ Module Module1
                 mae = mae - 1
                 If Mid(ss, mae, 1) = "(" Then
                     Do
-                        If Mid(ss, mae, 1) = "+" Then GoTo gogo
+                        If Mid(ss, mae, 1) = "+" Then GoTo ExitDO
                         mae = mae - 1
                     Loop
                 End If
             Loop
-gogo:       ss = Left(ss, mae - 1) & Bunpai(Mid(ss, mae, ushiro - mae + 1)) & Right(ss, Len(ss) - ushiro)
+ExitDO:     ss = Left(ss, mae - 1) & Bunpai(Mid(ss, mae, ushiro - mae + 1)) & Right(ss, Len(ss) - ushiro)
         Loop
 dbend:  Return ss
 
